@@ -458,7 +458,7 @@ Public Class TORTERIOFdoCompare
                     If trans Is Nothing Then trans = AcadDoc.TransactionManager.StartTransaction()
 
                     If acModelSpace Is Nothing Then
-                        acModelSpace = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(trans, AcadDoc.Database, OpenMode.ForWrite)
+                        acModelSpace = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(trans, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
                     End If
 
                     If ObjLay.IsValid = False Then
@@ -506,7 +506,7 @@ Public Class TORTERIOFdoCompare
                         If trans Is Nothing Then trans = AcadDoc.TransactionManager.StartTransaction()
 
                         If acModelSpace Is Nothing Then
-                            acModelSpace = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(trans, AcadDoc.Database, OpenMode.ForWrite)
+                            acModelSpace = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(trans, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
                         End If
 
                         If ObjLay.IsValid = False Then
@@ -554,7 +554,7 @@ Public Class TORTERIOFdoCompare
             ' below runs.
             trans = AcadDoc.TransactionManager.StartTransaction()
 
-            acModelSpace = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(trans, AcadDoc.Database, OpenMode.ForWrite)
+            acModelSpace = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.getModelSpace(trans, AcadDoc.Database, Autodesk.AutoCAD.DatabaseServices.OpenMode.ForWrite)
 
             ObjLay1 = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.createLayer(trans, AcadDoc.Database, ErrLayerName & "_" & ShpName1 & "_GrTol", 7, -1, 0.0, "", True, True, 0)
             ObjLay2 = TORTERIO.TORTERIOAcadConn.TORTERIOAcTools.createLayer(trans, AcadDoc.Database, ErrLayerName & "_" & ShpName1 & "_KlTol", 7, -1, 0.0, "", True, True, 0)

@@ -22,14 +22,14 @@ Namespace ObleTia
                     Dim tLocation As String = Reflection.Assembly.GetExecutingAssembly.Location
                     ' Strips the file name and then two folder levels: "C:\Apps\FdoLink\Bin\x.dll"
                     ' becomes "C:\Apps\FdoLink\Bin", then "C:\Apps\FdoLink", then "C:\Apps". The
-                    ' path must contain at least three backslashes, otherwise LastIndexOf returns
-                    ' -1 and Left throws.
-                    Dim tInstDir As String = Left(tLocation, tLocation.LastIndexOf("\"))
-                    tInstDir = Left(tInstDir, tInstDir.LastIndexOf("\"))
-                    tInstDir = Left(tInstDir, tInstDir.LastIndexOf("\"))
+                    ' path must contain at least three separators of this system, otherwise
+                    ' LastIndexOf returns -1 and Left throws.
+                    Dim tInstDir As String = Left(tLocation, tLocation.LastIndexOf(IO.Path.DirectorySeparatorChar))
+                    tInstDir = Left(tInstDir, tInstDir.LastIndexOf(IO.Path.DirectorySeparatorChar))
+                    tInstDir = Left(tInstDir, tInstDir.LastIndexOf(IO.Path.DirectorySeparatorChar))
 
-                    ' Stored with a trailing backslash so file names can be appended directly.
-                    My.Settings.TORTERIOAcadAppsPath = tInstDir & "\"
+                    ' Stored with a trailing separator so file names can be appended directly.
+                    My.Settings.TORTERIOAcadAppsPath = tInstDir & IO.Path.DirectorySeparatorChar
 
                     If Not TORTERIOTools.TORTERIOMessaging.MessagesErrOccured(LastID) Then
                         TORTERIOAcadConn.TORTERIOAcConn.AcSendMessage("Loading TORTERIO_FdoLink-Modules:", True, False, True)
