@@ -507,7 +507,7 @@ Namespace Autodesk.Gis.Map.Platform
             Return sb.ToString
         End Function
 
-        ''' <summary>Each rule of the layer definition: its kind, filter, legend label and colours.</summary>
+        ''' <summary>Each rule of the layer definition: its kind, filter, legend label, colours and line style and thickness.</summary>
         Private Shared Function DescribeRules(doc As System.Xml.Linq.XDocument) As List(Of String)
             Dim lines As New List(Of String)
             Dim rangeNo As Integer = 0
@@ -520,7 +520,8 @@ Namespace Autodesk.Gis.Map.Platform
                     Dim filter As String = Global.OSGeo.MapGuide.ShpSource.ChildText(rule, "Filter")
                     Dim label As String = Global.OSGeo.MapGuide.ShpSource.ChildText(rule, "LegendLabel")
                     Dim colours As New List(Of String)
-                    For Each c As System.Xml.Linq.XElement In rule.Descendants.Where(Function(e) e.Name.LocalName = "ForegroundColor" OrElse e.Name.LocalName = "Color")
+                    For Each c As System.Xml.Linq.XElement In rule.Descendants.Where(Function(e) e.Name.LocalName = "ForegroundColor" OrElse e.Name.LocalName = "Color" OrElse
+                                                                                         e.Name.LocalName = "LineStyle" OrElse e.Name.LocalName = "Thickness")
                         colours.Add(c.Parent.Name.LocalName & "." & c.Name.LocalName & "=" & c.Value)
                     Next
                     lines.Add("  " & rule.Name.LocalName & " filter """ & If(filter, "") & """ label """ & If(label, "") & """" &
