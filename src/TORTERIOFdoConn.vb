@@ -1295,7 +1295,7 @@ Public Class TORTERIOFdoConn
                             colPointRules(colPointRules.GetUpperBound(0)) = ObleTia.AcadVersionSpecific.createPointRule(fillType, strokeType, "", "", OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType.Points)
                         End If
                         If Not colPointRules Is Nothing AndAlso
-                            colPointRules.GetUpperBound(0) > 0 Then
+                            colPointRules.GetUpperBound(0) >= 0 Then
                             Dim pointStyle As LayerDefinition.PointTypeStyleType = New LayerDefinition.PointTypeStyleType()
                             pointStyle.DisplayAsText = False
                             pointStyle.AllowOverpost = False
