@@ -916,6 +916,7 @@ Public Class TORTERIOFdoConn
                     End If
                 Else
                     Debug.Print("FDO-Geom filtered out")
+                    AcadPoly2d.Erase()
                 End If
             Else
                 Debug.Print("Fehler bei Ableitung von FDO- zu AutoCAD-Geometrie")
