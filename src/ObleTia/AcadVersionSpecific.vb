@@ -747,7 +747,7 @@ Module AcadVersionSpecific
                                                 While linString.MoveNext()
                                                     Dim curPoint As Global.OSGeo.MapGuide.MgCoordinate = linString.GetCurrent
                                                     Dim acadP As New Autodesk.AutoCAD.Geometry.Point2d(curPoint.X, curPoint.Y)
-                                                    If acadP = CurrentPolygonPoint Then
+                                                    If Not RoWAcadBuilder Is Nothing AndAlso acadP = CurrentPolygonPoint Then
                                                         If Not RoWAcadBuilder Is Nothing AndAlso RoWAcadBuilder.NumberOfVertices > 1 Then
                                                             retVal.Add(RoWAcadBuilder)
                                                         End If
