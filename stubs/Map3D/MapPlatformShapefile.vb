@@ -254,7 +254,10 @@ Namespace OSGeo.MapGuide
                         Throw New MgException("Value '" & Convert.ToString(v) & "' does not fit field " & field.Name & ": " & ex.Message, ex)
                     End Try
                 Next
-                all.Add(New NetTopologySuite.Features.Feature(nf.Geometry, attrs))
+                ' The SHP writer takes an X/Y-only point's Y as its Z and M: give it a NaN Z (written as 0).
+                Dim g As NetTopologySuite.Geometries.Geometry = nf.Geometry
+                If TypeOf g Is NetTopologySuite.Geometries.Point AndAlso Double.IsNaN(g.Coordinate.Z) Then g = MgGeometryFactory.HostFactory.CreatePoint(New NetTopologySuite.Geometries.CoordinateZ(g.Coordinate.X, g.Coordinate.Y))
+                all.Add(New NetTopologySuite.Features.Feature(g, attrs))
             Next
 
             Dim tempDir As String = IO.Path.Combine(IO.Path.GetTempPath, "mapplatform_" & Guid.NewGuid.ToString("N"))
@@ -266,6 +269,7 @@ Namespace OSGeo.MapGuide
                     Using writer As NetTopologySuite.IO.Esri.Shapefiles.Writers.ShapefileWriter = NetTopologySuite.IO.Esri.Shapefile.OpenWrite(tempShp, options)
                         writer.Write(all)
                     End Using
+                    KeepRingOrder(tempShp, newFeatures)
                 Catch ex As Exception
                     Throw New MgException("Cannot write shapefile '" & file.ShpPath & "': " & ex.Message, ex)
                 End Try
@@ -280,6 +284,36 @@ Namespace OSGeo.MapGuide
                 Catch
                 End Try
             End Try
+        End Sub
+
+        ''' <summary>
+        ''' The SHP writer turns every shell clockwise and every hole counterclockwise; the provider
+        ''' writes the rings of new polygons in the vertex order it is given, so their X and Y are
+        ''' put back in that order (new features have no Z or M of their own).
+        ''' </summary>
+        Private Shared Sub KeepRingOrder(shpPath As String, newFeatures As List(Of ShpFeature))
+            Dim bytes As Byte() = IO.File.ReadAllBytes(shpPath)
+            Dim records As New List(Of Integer)
+            Dim pos As Integer = 100
+            While pos + 8 <= bytes.Length
+                records.Add(pos + 8)
+                pos += 8 + 2 * ((bytes(pos + 4) * 256 + bytes(pos + 5)) * 65536 + bytes(pos + 6) * 256 + bytes(pos + 7))
+            End While
+            For i As Integer = 0 To newFeatures.Count - 1
+                Dim g As NetTopologySuite.Geometries.Geometry = newFeatures(i).Geometry
+                If Not TypeOf g Is NetTopologySuite.Geometries.Polygon AndAlso Not TypeOf g Is NetTopologySuite.Geometries.MultiPolygon Then Continue For
+                Dim rec As Integer = records(records.Count - newFeatures.Count + i)
+                Dim at As Integer = rec + 44 + 4 * BitConverter.ToInt32(bytes, rec + 36)
+                For n As Integer = 0 To g.NumGeometries - 1
+                    Dim pg As NetTopologySuite.Geometries.Polygon = DirectCast(g.GetGeometryN(n), NetTopologySuite.Geometries.Polygon)
+                    For Each c As NetTopologySuite.Geometries.Coordinate In pg.Shell.Coordinates.Concat(pg.Holes.SelectMany(Function(h) h.Coordinates))
+                        BitConverter.GetBytes(c.X).CopyTo(bytes, at)
+                        BitConverter.GetBytes(c.Y).CopyTo(bytes, at + 8)
+                        at += 16
+                    Next
+                Next
+            Next
+            IO.File.WriteAllBytes(shpPath, bytes)
         End Sub
     End Class
 
