@@ -194,7 +194,7 @@ Public Class TORTERIOFdoCompare
         Friend ReadOnly Property Center2D As Point3d
             Get
                 If pCenter2DEvaluated = False Then
-                    pCenter2D = New Point3d((pExtentsTolO.MinPoint.X + pExtentsTolO.MaxPoint.X) / 2.0, (pExtentsTolO.MinPoint.Y + pExtentsTolO.MaxPoint.Y) / 2.0, 0.0)
+                    pCenter2D = New Point3d((pExtents.MinPoint.X + pExtents.MaxPoint.X) / 2.0, (pExtents.MinPoint.Y + pExtents.MaxPoint.Y) / 2.0, 0.0)
                 End If
 
                 Return pCenter2D
