@@ -137,7 +137,7 @@ Namespace TORTERIOAcadConn
         Public Shared Function isPointInside(ByVal MPoly As MPolygon, ByVal Pnt As Point3d, ByVal Tolerance As Double) As Boolean
             Dim LoopCount As Integer = 0
             For i As Integer = 0 To MPoly.NumMPolygonLoops - 1
-                Dim Verts As List(Of BulgeVertex) = MPoly.GetMPolygonLoopAt(i).Cast(Of BulgeVertex).ToList
+                Dim Verts As List(Of BulgeVertex) = MPoly.GetMPolygonLoopAt(i).ToList
                 Dim Inside As Boolean = False
                 For j As Integer = 0 To Verts.Count - 1
                     Dim A As Point2d = Verts(j).Vertex

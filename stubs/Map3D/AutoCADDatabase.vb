@@ -219,13 +219,6 @@ Namespace Autodesk.AutoCAD.DatabaseServices
             End Get
         End Property
 
-        Public ReadOnly Property EndPoint As Point3d
-            Get
-                Dim pts As List(Of Point3d) = Segments()
-                Return pts(pts.Count - 1)
-            End Get
-        End Property
-
         Public ReadOnly Property EndParam As Double
             Get
                 Return Segments.Count - 1

@@ -479,10 +479,6 @@ Namespace OSGeo.MapGuide
             Return ValueOf(DefOf(propertyName)) Is Nothing
         End Function
 
-        Public Function IsNull(index As Integer) As Boolean
-            Return ValueOf(DefAt(index)) Is Nothing
-        End Function
-
         ''' <summary>A String value; values of other data types are given as invariant text.</summary>
         Public Function GetString(propertyName As String) As String
             Return AsString(DefOf(propertyName))
@@ -513,10 +509,6 @@ Namespace OSGeo.MapGuide
         ''' <summary>The geometry as AGF bytes (read them with MgAgfReaderWriter).</summary>
         Public Function GetGeometry(propertyName As String) As MgByteReader
             Return AsGeometry(DefOf(propertyName))
-        End Function
-
-        Public Function GetGeometry(index As Integer) As MgByteReader
-            Return AsGeometry(DefAt(index))
         End Function
 
         ' --- helpers ---

@@ -282,17 +282,6 @@ Namespace OSGeo.MapGuide
                 Return MgGeometryType.MultiPoint
             End Get
         End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return HostGeometry.NumGeometries
-            End Get
-        End Property
-
-        Public Function GetPoint(index As Integer) As MgPoint
-            If index < 0 OrElse index >= Count Then Throw New MgException("GetPoint: index " & index & " out of range")
-            Return New MgPoint(DirectCast(HostGeometry.GetGeometryN(index), NetTopologySuite.Geometries.Point))
-        End Function
     End Class
 
     Public Class MgMultiLineString
@@ -307,17 +296,6 @@ Namespace OSGeo.MapGuide
                 Return MgGeometryType.MultiLineString
             End Get
         End Property
-
-        Public ReadOnly Property Count As Integer
-            Get
-                Return HostGeometry.NumGeometries
-            End Get
-        End Property
-
-        Public Function GetLineString(index As Integer) As MgLineString
-            If index < 0 OrElse index >= Count Then Throw New MgException("GetLineString: index " & index & " out of range")
-            Return New MgLineString(DirectCast(HostGeometry.GetGeometryN(index), NetTopologySuite.Geometries.LineString))
-        End Function
     End Class
 
     Public Class MgMultiPolygon
