@@ -104,6 +104,7 @@ Friend Module AcadVersionSpecific
                     Catch ex As Exception
                         TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Ableitung der FDO-Datenstruktur", "TORTERIO.TORTERIOFdoConn.getShpDataFieldNames", ex, TORTERIOMessaging.MsgTypes.FatalError, False, Nothing)
                     End Try
+                    readerv.Close()
                 End If
             Catch ex As Exception
                 TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Analyse der Shape-Datenstruktur", "TORTERIO.TORTERIOFdoConn.getShpDataFieldNames", ex, TORTERIOTools.TORTERIOMessaging.MsgTypes.FatalError, False, Nothing)
@@ -161,8 +162,8 @@ Friend Module AcadVersionSpecific
                                         ' False, but the remaining rows are still written.
                                         Dim AcadPnt As DBPoint = CType(dtRow("DBEnt"), DBPoint)
                                         FdoGeom = convertAcadPoint_to_FdoGeom(AcadPnt)
-                                    ' Open polylines become line strings and closed ones become
-                                    ' polygons without holes. Vertex order is kept as stored.
+                                    ' Open and closed polylines become line strings, as a line
+                                    ' layer takes no polygons. Vertex order is kept as stored.
                                     Case 2
                                         Dim AcadPLine As Polyline = CType(dtRow("DBEnt"), Polyline)
                                         FdoGeom = convertAcadPLine_to_FdoGeom(AcadPLine)
@@ -214,7 +215,7 @@ Friend Module AcadVersionSpecific
                                                 Case MgPropertyType.Single
                                                     FdoDataRowProCol.Add(New MgSingleProperty(DataPropDef.Name, Single.Parse(PropValueStr)))
                                                 Case MgPropertyType.Double
-                                                    FdoDataRowProCol.Add(New MgDoubleProperty(DataPropDef.Name, Double.Parse(PropValueStr.Replace(",", "."))))
+                                                    FdoDataRowProCol.Add(New MgDoubleProperty(DataPropDef.Name, Double.Parse(PropValueStr.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)))
                                                 Case MgPropertyType.Int16
                                                     FdoDataRowProCol.Add(New MgInt16Property(DataPropDef.Name, Int16.Parse(PropValueStr)))
                                                 Case MgPropertyType.Int32
@@ -388,12 +389,7 @@ Friend Module AcadVersionSpecific
         Try
             Dim GeomFactory As New MgGeometryFactory
             Dim FdoPolyVertCol As MgCoordinateCollection = convertAcadPoly_to_FdoGeomVertizes(GeomFactory, AcadPLine)
-            If AcadPLine.Closed Then
-                Dim FdoRing As MgLinearRing = GeomFactory.CreateLinearRing(FdoPolyVertCol)
-                FdoGeom = GeomFactory.CreatePolygon(FdoRing, Nothing)
-            Else
-                FdoGeom = GeomFactory.CreateLineString(FdoPolyVertCol)
-            End If
+            FdoGeom = GeomFactory.CreateLineString(FdoPolyVertCol)
         Catch ex As Exception
             TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Konvertierung Polylinie==>FDO", "TORTERIO.TORTERIOFdoConn.convertAcadPLine_to_FdoGeom", ex, TORTERIOMessaging.MsgTypes.FatalError, False, Nothing)
             FdoGeom = Nothing
@@ -510,7 +506,7 @@ Friend Module AcadVersionSpecific
                         Dim FdoFeatReaderTmp As MgFeatureReader = FdoOpts.GetSelectedFeatures(FdoLayerTmp, FdoLayerTmp.FeatureClassName, False)
                         Dim geometryProp As String = FdoLayerTmp.GetClassDefinition.DefaultGeometryPropertyName
                         ' Layers without a default geometry property are skipped.
-                        If String.IsNullOrEmpty(geometryProp) Then Continue For
+                        If String.IsNullOrEmpty(geometryProp) Then FdoFeatReaderTmp.Close() : Continue For
                         While FdoFeatReaderTmp.ReadNext
                             Dim geometryValue As MgByteReader = FdoFeatReaderTmp.GetGeometry(geometryProp)
                             Dim agfRW As MgAgfReaderWriter = New MgAgfReaderWriter()
@@ -591,6 +587,7 @@ Friend Module AcadVersionSpecific
                                                 ' every loop. The exterior ring is appended first,
                                                 ' then the interior rings in their stored order.
                                                 MPoly.AppendLoopFromBoundary(OutlinePLine, ConvertWorkedOk, Tolerance)
+                                                OutlinePLine.Dispose()
                                                 If CType(geometry, MgPolygon).GetInteriorRingCount > 0 Then
                                                     For IsletIdx As Integer = 0 To CType(geometry, MgPolygon).GetInteriorRingCount - 1
                                                         Dim AcadPLineInner As Polyline2d = Nothing
@@ -618,6 +615,7 @@ Friend Module AcadVersionSpecific
                                 End Select
                             End If
                         End While
+                        FdoFeatReaderTmp.Close()
                     Next
                 End If
             End If
@@ -655,7 +653,7 @@ Friend Module AcadVersionSpecific
                     For Each FdoLayerTmp As MgLayerBase In FdoOpts.GetLayers
                         Dim FdoFeatReaderTmp As MgFeatureReader = FdoOpts.GetSelectedFeatures(FdoLayerTmp, FdoLayerTmp.FeatureClassName, False)
                         Dim geometryProp As String = FdoLayerTmp.GetClassDefinition.DefaultGeometryPropertyName
-                        If String.IsNullOrEmpty(geometryProp) Then Continue For
+                        If String.IsNullOrEmpty(geometryProp) Then FdoFeatReaderTmp.Close() : Continue For
                         While FdoFeatReaderTmp.ReadNext
                             Dim geometryValue As MgByteReader = FdoFeatReaderTmp.GetGeometry(geometryProp)
                             Dim agfRW As MgAgfReaderWriter = New MgAgfReaderWriter()
@@ -693,6 +691,7 @@ Friend Module AcadVersionSpecific
                                 End Select
                             End If
                         End While
+                        FdoFeatReaderTmp.Close()
                     Next
                 End If
             End If
@@ -714,8 +713,7 @@ Friend Module AcadVersionSpecific
             If SingleEntOnly Then
                 Dim AcadPER As PromptEntityResult = AcadDocED.GetEntity(MsgStr)
                 If AcadPER.Status = PromptStatus.OK Then
-                    Dim AcadPSR As PromptSelectionResult = AcadDocED.SelectLast
-                    AcadPSS = AcadPSR.Value
+                    AcadPSS = SelectionSet.FromObjectIds(New ObjectId() {AcadPER.ObjectId})
                 End If
             Else
                 Dim PO As New PromptSelectionOptions
@@ -740,7 +738,7 @@ Friend Module AcadVersionSpecific
     ''' Registers the shapefile at SHPFileName as the library feature source ResIDStr plus
     ''' ".FeatureSource". For each feature class with a geometry property, it builds a layer
     ''' definition with one solid area style and adds it to the current map as LayerName. Any
-    ''' exception ends the sub without a message.
+    ''' exception ends the sub with a message.
     ''' </summary>
     Public Sub LoadShp()
         Try
@@ -752,7 +750,7 @@ Friend Module AcadVersionSpecific
             ShpFeatureSource.Parameter = New TORTERIO.OSGeo.MapGuide.Schema.FeatureSource.NameValuePairType() {NewParam}
             Dim sw As New System.IO.StringWriter()
             Dim xmlSer As New System.Xml.Serialization.XmlSerializer(ShpFeatureSource.GetType)
-            xmlSer.Serialize(sw, ShpFeatureSource)
+            xmlSer.Serialize(System.Xml.XmlWriter.Create(sw, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), ShpFeatureSource)
             Dim GeneratedXmlDoc As String = sw.ToString()
             Debug.Print("")
             'Ressource setzen...
@@ -814,7 +812,7 @@ Friend Module AcadVersionSpecific
                     Dim scaleRange As New TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.VectorScaleRangeType
                     scaleRange.Items = New TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.AreaTypeStyleType() {areaStyle}
                     Dim vectorLayer As New TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.VectorLayerDefinitionType
-                    vectorLayer.VectorScaleRange = New TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.VectorScaleRangeType(1) {}
+                    vectorLayer.VectorScaleRange = New TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.VectorScaleRangeType(0) {}
                     vectorLayer.VectorScaleRange.SetValue(scaleRange, 0)
                     vectorLayer.ResourceId = acResource.ToString
                     ' The feature name is schema-qualified: schema S and class C give "S:C".
@@ -826,7 +824,7 @@ Friend Module AcadVersionSpecific
                     FdoLayer.version = "1.2.0"
                     sw = New System.IO.StringWriter()
                     xmlSer = New System.Xml.Serialization.XmlSerializer(FdoLayer.GetType)
-                    xmlSer.Serialize(sw, FdoLayer)
+                    xmlSer.Serialize(System.Xml.XmlWriter.Create(sw, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), FdoLayer)
                     Dim GeneratedXmlDocLyr As String = sw.ToString()
                     'Ressource setzen...
                     Dim ByteSourceBufLyr() As Byte = System.Text.Encoding.Unicode.GetBytes(GeneratedXmlDocLyr)
@@ -842,7 +840,7 @@ Friend Module AcadVersionSpecific
                 Next
             Next
         Catch ex As Exception
-
+            TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler beim Laden des Shapes '" & SHPFileName & "'", "TORTERIO.AcadVersionSpecific.LoadShp", ex, TORTERIOMessaging.MsgTypes.FatalError, False, Nothing)
         End Try
     End Sub
 
@@ -866,7 +864,7 @@ Friend Module AcadVersionSpecific
 
         Dim sw As New System.IO.StringWriter()
         Dim xmlSer As New System.Xml.Serialization.XmlSerializer(ShpFeatureSource.GetType)
-        xmlSer.Serialize(sw, ShpFeatureSource)
+        xmlSer.Serialize(System.Xml.XmlWriter.Create(sw, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), ShpFeatureSource)
         Dim GeneratedXmlDoc As String = sw.ToString()
 
         Dim ByteSourceBuf() As Byte = System.Text.Encoding.Unicode.GetBytes(GeneratedXmlDoc)
@@ -997,7 +995,7 @@ Friend Module AcadVersionSpecific
         Dim areaSym As New TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.AreaSymbolizationFillType()
         areaSym.Fill = areaFillType
         areaSym.Stroke = areaStroke
-        Dim areaSymRule As TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.AreaRuleType = createAreaRule(defaultColor.Color, "Solid", "0.0", LineWeightUnit, "", "", "", "")
+        Dim areaSymRule As TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.AreaRuleType = createAreaRule(areaFillType, areaStroke, "", "")
 
         Dim areaStyle As New TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.AreaTypeStyleType
         areaStyle.AreaRule = New TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.AreaRuleType() {areaSymRule}

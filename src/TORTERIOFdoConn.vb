@@ -1245,7 +1245,7 @@ Public Class TORTERIOFdoConn
                         LayerType.VectorScaleRange.SetValue(tSR, 0)
                         Using strWrt As New IO.StringWriter()
                             Dim newS As New XmlSerializer(ldObj.GetType)
-                            newS.Serialize(strWrt, ldObj)
+                            newS.Serialize(System.Xml.XmlWriter.Create(strWrt, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), ldObj)
                             ' The serialized text is written to the layer definition resource as
                             ' UTF-8 bytes, and ForceRefresh then redraws the layer.
                             Dim bytes As Byte() = StringToBytes(strWrt.ToString())
@@ -1273,7 +1273,7 @@ Public Class TORTERIOFdoConn
                         LayerType.VectorScaleRange(0).Items.SetValue(colLineRules, 0)
                         Using strWrt As New IO.StringWriter()
                             Dim newS As New XmlSerializer(ldObj.GetType)
-                            newS.Serialize(strWrt, ldObj)
+                            newS.Serialize(System.Xml.XmlWriter.Create(strWrt, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), ldObj)
                             Dim bytes As Byte() = StringToBytes(strWrt.ToString())
                             Dim bldSrc As New MgByteSource(bytes, bytes.Length)
                             resSvc.SetResource(acLayer.LayerDefinition, bldSrc.GetReader, Nothing)
@@ -1310,7 +1310,7 @@ Public Class TORTERIOFdoConn
                             LayerType.VectorScaleRange.SetValue(scaleRange, 0)
                             Using strWrt As New IO.StringWriter()
                                 Dim newS As New XmlSerializer(ldObj.GetType)
-                                newS.Serialize(strWrt, ldObj)
+                                newS.Serialize(System.Xml.XmlWriter.Create(strWrt, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), ldObj)
                                 Dim bytes As Byte() = StringToBytes(strWrt.ToString())
                                 Dim bldSrc As New MgByteSource(bytes, bytes.Length)
                                 resSvc.SetResource(acLayer.LayerDefinition, bldSrc.GetReader, Nothing)

@@ -121,6 +121,7 @@ Module AcadVersionSpecific
                     Catch ex As Exception
                         TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Ableitung der FDO-Datenstruktur", "TORTERIO.TORTERIOFdoConn.getShpDataFieldNames", ex)
                     End Try
+                    FeatureReader.Close()
                 End If
             Catch ex As Exception
                 TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Analyse der Shape-Datenstruktur", "TORTERIO.TORTERIOFdoConn.getShpDataFieldNames", ex)
@@ -250,10 +251,9 @@ Module AcadVersionSpecific
                                                     FDOProperty.Add(New Global.OSGeo.MapGuide.MgSingleProperty(DataPropDef.Name, Single.Parse(FdoPropertyStr)))
                                                 Case Global.OSGeo.MapGuide.MgPropertyType.Double
                                                     ' Commas become periods before parsing, so "12,5" is
-                                                    ' passed on as "12.5". Double.Parse still uses the
-                                                    ' current culture, so how that string is read
-                                                    ' depends on the culture's decimal separator.
-                                                    FDOProperty.Add(New Global.OSGeo.MapGuide.MgDoubleProperty(DataPropDef.Name, Double.Parse(FdoPropertyStr.Replace(",", "."))))
+                                                    ' read as 12.5 whatever the culture's decimal
+                                                    ' separator.
+                                                    FDOProperty.Add(New Global.OSGeo.MapGuide.MgDoubleProperty(DataPropDef.Name, Double.Parse(FdoPropertyStr.Replace(",", "."), Globalization.CultureInfo.InvariantCulture)))
                                                     '20080416 Strings sind länger, resp. MgDoubleProperty .....
                                                 Case Global.OSGeo.MapGuide.MgPropertyType.Int16
                                                     FDOProperty.Add(New Global.OSGeo.MapGuide.MgInt16Property(DataPropDef.Name, Int16.Parse(FdoPropertyStr)))
@@ -461,15 +461,15 @@ Module AcadVersionSpecific
     End Function
 
     ''' <summary>
-    ''' Konvertierung einer AutoCAD-Polylinie nach MgGeometry: Dabei MUSS der Typ entweder 
+    ''' Konvertierung einer AutoCAD-Polylinie nach MgGeometry für einen Linienlayer: Dabei MUSS der Typ entweder 
     ''' <list type="bullet">
     ''' <item>LineString, wenn die Polylinie NICHT geschlossen ist, sondern 2 verschiedene Endpunkte aufweist oder </item>
-    ''' <item>Polygon, wenn die Polylinie geschlossen ist </item>
+    ''' <item>geschlossener LineString, wenn die Polylinie geschlossen ist </item>
     ''' </list>
     ''' sein!
     ''' </summary>
     ''' <param name="AcadPLine">In &lt;AcadSym&gt; gespeicherte AutoCAD-Polylinie, die konvertiert werden soll</param>
-    ''' <returns>Pointer auf FDO-Polygon</returns>
+    ''' <returns>Pointer auf FDO-LineString</returns>
     Private Function convertAcadPLine_to_FdoGeom(ByRef AcadPLine As Autodesk.AutoCAD.DatabaseServices.Polyline) As Global.OSGeo.MapGuide.MgGeometry
         ' 20070323 Aus Entity-Routine...
 
@@ -480,15 +480,10 @@ Module AcadVersionSpecific
             Dim GeomFactory As New Global.OSGeo.MapGuide.MgGeometryFactory
 
             Dim Koorlist As Global.OSGeo.MapGuide.MgCoordinateCollection = convertAcadPoly_to_FdoGeomVertizes(GeomFactory, AcadPLine)
-            ' Closed decides the result type: a closed polyline gives a polygon without holes, an
-            ' open one gives a line string. Vertex order stays as drawn, because no orientation is
+            ' A line layer takes line strings only: a closed polyline repeats its first vertex and
+            ' gives a closed line string. Vertex order stays as drawn, because no orientation is
             ' requested.
-            If AcadPLine.Closed = True Then ' Dann wird eine Spezialgeometrie erzeugt...
-                Dim Polygone_Aussenring As Global.OSGeo.MapGuide.MgLinearRing = GeomFactory.CreateLinearRing(Koorlist)
-                retVal = GeomFactory.CreatePolygon(Polygone_Aussenring, Nothing)
-            Else ' Sie ist nicht geschlossen => Linienzug !
-                retVal = GeomFactory.CreateLineString(Koorlist)
-            End If
+            retVal = GeomFactory.CreateLineString(Koorlist)
         Catch ex As Exception
             TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler bei Konvertierung Polylinie==>FDO", "TORTERIO.TORTERIOFdoConn.convertAcadPLine_to_FdoGeom", ex)
             retVal = Nothing
@@ -780,6 +775,7 @@ Module AcadVersionSpecific
                                                     ' rings included. Tolerance is passed unchanged to
                                                     ' each append.
                                                     AddPolygon.AppendLoopFromBoundary(AddPline, IsIsland, Tolerance)
+                                                    AddPline.Dispose()
 
                                                     'Analog innenliegende Bögen generieren....
                                                     If CType(geom, Global.OSGeo.MapGuide.MgPolygon).GetInteriorRingCount > 0 Then
@@ -813,6 +809,7 @@ Module AcadVersionSpecific
                                 End If
                             End While
                         End If
+                        FeatReader.Close()
                     Next
                     'Selection-Liste (FDO) ==> AutoCAD-Objekte, Liste erstellen...
                 Else
@@ -965,6 +962,7 @@ Module AcadVersionSpecific
                                 End If
                             End While
                         End If
+                        FeatReader.Close()
                     Next
                 Else
                 End If
@@ -1059,10 +1057,11 @@ Module AcadVersionSpecific
             fs.Parameter = {SHPParameter}
 
             ' XmlSerializer writing into a StringWriter yields a UTF-16 string. Its bytes are
-            ' converted to UTF-8 before going into the byte source.
+            ' converted to UTF-8 before going into the byte source, so the XML declaration, which
+            ' would name UTF-16, is left out.
             Dim fsw As New System.IO.StringWriter()
             Dim serializer As New System.Xml.Serialization.XmlSerializer(fs.GetType())
-            serializer.Serialize(fsw, fs)
+            serializer.Serialize(System.Xml.XmlWriter.Create(fsw, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), fs)
             Dim fsXml As String = fsw.ToString
             Debug.Print("")
 
@@ -1151,7 +1150,7 @@ Module AcadVersionSpecific
                         ' Add the VectorScaleRange to a new VectorLayerDefinition.
                         Dim LayDefVectorLayerDef As New OSGeo.MapGuide.Schema.LayerDefinition.VectorLayerDefinitionType()
 
-                        LayDefVectorLayerDef.VectorScaleRange = New OSGeo.MapGuide.Schema.LayerDefinition.VectorScaleRangeType(1) {}
+                        LayDefVectorLayerDef.VectorScaleRange = New OSGeo.MapGuide.Schema.LayerDefinition.VectorScaleRangeType(0) {}
                         LayDefVectorLayerDef.VectorScaleRange.SetValue(LayDefVectorScaleRange, 0)
 
                         LayDefVectorLayerDef.ResourceId = fsId.ToString
@@ -1167,7 +1166,7 @@ Module AcadVersionSpecific
                         'Serialization/Deserialization and conversion, if necessary
                         Dim ResStream As New System.IO.StringWriter
                         Dim ResSerializer As New System.Xml.Serialization.XmlSerializer(LayDefinition.GetType())
-                        ResSerializer.Serialize(ResStream, LayDefinition)
+                        ResSerializer.Serialize(System.Xml.XmlWriter.Create(ResStream, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), LayDefinition)
                         Dim ResString As String = ResStream.ToString
                         Dim ResBytes As Byte() = System.Text.Encoding.Unicode.GetBytes(ResString)
                         Dim ResConvBytes As Byte() = System.Text.Encoding.Convert(System.Text.Encoding.Unicode, System.Text.Encoding.UTF8, ResBytes)
@@ -1187,6 +1186,7 @@ Module AcadVersionSpecific
                 Next
             Next
         Catch ex As Exception
+            TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler beim Laden des Shapes '" & SHPFileName & "'", "TORTERIO.ObleTia.AcadVersionSpecific.LoadShp", ex)
         End Try
     End Sub
 
@@ -1215,7 +1215,7 @@ Module AcadVersionSpecific
 
         Dim fsw As New System.IO.StringWriter()
         Dim serializer As New System.Xml.Serialization.XmlSerializer(fs.GetType())
-        serializer.Serialize(fsw, fs)
+        serializer.Serialize(System.Xml.XmlWriter.Create(fsw, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), fs)
         Dim fsXml As String = fsw.ToString
 
         'write the FeatureSource to Library://FLWI.FeatureSource
@@ -1448,7 +1448,7 @@ Module AcadVersionSpecific
         Dim areaFill As New OSGeo.MapGuide.Schema.LayerDefinition.AreaSymbolizationFillType
         areaFill.Fill = fill
         areaFill.Stroke = stroke
-        ruleNav = createAreaRule(defaultColor.Color, "Solid", "0.0", LineWeightUnit, "", "", "", "")
+        ruleNav = createAreaRule(fill, stroke, "", "")
 
 
 

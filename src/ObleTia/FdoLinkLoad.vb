@@ -83,7 +83,7 @@ Namespace ObleTia
                         Debug.Print(xDebug)
 
                     Catch ex As System.Exception
-                        Debug.Print(xDebug)
+                        TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler beim Laden der Shape-Geometrien", "TORTERIO.ObleTia.FdoLinkLoad.FdoLinkCommands.XXX_TestFdoLink_01", ex)
                     End Try
                 Finally
                     ' The lock is released even when loading throws. It stays Nothing if

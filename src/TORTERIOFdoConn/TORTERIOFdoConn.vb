@@ -1645,7 +1645,7 @@ Public Class TORTERIOFdoConn
 
                         Using stW As New StringWriter
                             xSer1 = New XmlSerializer(ShpObj.GetType)
-                            xSer1.Serialize(stW, ShpObj)
+                            xSer1.Serialize(System.Xml.XmlWriter.Create(stW, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), ShpObj)
 
                             ' The XML text is turned into UTF-8 bytes before it goes into
                             ' MgByteSource.
@@ -1679,7 +1679,7 @@ Public Class TORTERIOFdoConn
 
                         Using stW As New StringWriter
                             xSer1 = New XmlSerializer(ShpObj.GetType)
-                            xSer1.Serialize(stW, ShpObj)
+                            xSer1.Serialize(System.Xml.XmlWriter.Create(stW, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), ShpObj)
                             MyBytes = StringToBytes(stW.ToString())
                             ByteSrc = New Global.OSGeo.MapGuide.MgByteSource(MyBytes, MyBytes.Length)
                             MgRessSvc.SetResource(ShapeLay.LayerDefinition, ByteSrc.GetReader, Nothing)
@@ -1728,7 +1728,7 @@ Public Class TORTERIOFdoConn
 
                             Using stWPnt As New StringWriter
                                 xSer2 = New XmlSerializer(ShpObj.GetType)
-                                xSer2.Serialize(stWPnt, ShpObj)
+                                xSer2.Serialize(System.Xml.XmlWriter.Create(stWPnt, New System.Xml.XmlWriterSettings With {.OmitXmlDeclaration = True}), ShpObj)
 
                                 MyBytesPnt = StringToBytes(stWPnt.ToString())
                                 ByteSrcPnt = New Global.OSGeo.MapGuide.MgByteSource(MyBytesPnt, MyBytesPnt.Length)

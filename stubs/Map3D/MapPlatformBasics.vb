@@ -209,7 +209,7 @@ Namespace OSGeo.MapGuide
             End If
             Dim xmlText As String = content.HostText()
             Try
-                System.Xml.Linq.XDocument.Parse(xmlText)
+                System.Xml.Linq.XDocument.Load(New IO.MemoryStream(content.HostBytes))
             Catch ex As Exception
                 Throw New MgException("SetResource: content of " & resource.ToString & " is not XML: " & ex.Message, ex)
             End Try

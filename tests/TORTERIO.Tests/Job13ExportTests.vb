@@ -103,6 +103,33 @@ Public Class Job13ExportTests
     End Sub
 
     <Fact>
+    Public Sub WriteEntsToFDO_ClosedPolylineIntoLineLayer_IsWrittenAsClosedLine()
+        Dim shp As String = Attach("LINESTRING (0 0, 1 1)")
+        Dim table As DataTable = Structure_("EXPORT")
+        AddRow(table, PLine(True, 1, 2, 3, 4, 5, 2), 8)
+
+        Assert.True(TORTERIOFdoConn.writeEntsToFDO(table))
+
+        Assert.Equal("LINESTRING (1 2, 3 4, 5 2, 1 2)", Wkt(ReadShp(shp)(1).Geometry))
+    End Sub
+
+    <Fact>
+    Public Sub WriteEntsToFDO_DecimalUnderCommaCulture_KeepsItsValue()
+        Dim shp As String = Attach("POINT (1 1)")
+        Dim table As DataTable = Structure_("EXPORT")
+        AddRow(table, New DBPoint(New Point3d(5, 6, 0)), 7)
+        Dim oldCulture As Globalization.CultureInfo = Threading.Thread.CurrentThread.CurrentCulture
+        Threading.Thread.CurrentThread.CurrentCulture = New Globalization.CultureInfo("de-DE")
+        Try
+            Assert.True(TORTERIOFdoConn.writeEntsToFDO(table))
+        Finally
+            Threading.Thread.CurrentThread.CurrentCulture = oldCulture
+        End Try
+
+        Assert.Equal(7.25, CDbl(ReadShp(shp)(1).Attributes("VALUE")))
+    End Sub
+
+    <Fact>
     Public Sub WriteEntsToFDO_ReadOnlyAndEmptyCells_LeftOutOfTheInsert()
         Dim shp As String = Attach("POINT (1 1)")
         Dim table As DataTable = Structure_("EXPORT")
