@@ -699,8 +699,8 @@ Public Class TORTERIOFdoCompare
                 If Not (RestrictedFieldNameArr Is Nothing) Then
                     If Not (RestrictedFieldNameArr.GetUpperBound(0) < 0) Then
                         For i As Integer = 0 To FtrRdr.GetPropertyCount - 1
-                            Dim PropName As String = FtrRdr.GetPropertyName(i).ToUpper
-                            If Array.IndexOf(RestrictedFieldNameArr, PropName) >= 0 Then
+                            Dim PropName As String = FtrRdr.GetPropertyName(i)
+                            If Array.IndexOf(RestrictedFieldNameArr, PropName.ToUpper) >= 0 Then
                                 'Feld wird verarbeitet
                                 Select Case FtrRdr.GetPropertyType(PropName)
                                     Case MgPropertyType.Double
@@ -776,6 +776,7 @@ Public Class TORTERIOFdoCompare
                 retVal = True
             Catch ex As System.Exception
                 TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler in Datenauswertung", "TORTERIO.TORTERIOFdoConn.TORTERIOFdoCompare.createRowData", ex, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
+                retVal = False
             End Try
         End If
 

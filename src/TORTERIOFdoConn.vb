@@ -154,7 +154,7 @@ Public Class TORTERIOFdoConn
                 End If
                 If CompType = 1 Then
                     ' Durchführung mit Shapes als Gemometrie
-                    If compareGeom(AcadDoc, ShpTable1, ShpTable2, RasterExtents, RasterDist, IDFieldNameSplit) = False Then
+                    If retVal = True AndAlso compareGeom(AcadDoc, ShpTable1, ShpTable2, RasterExtents, RasterDist, IDFieldNameSplit) = False Then
                         TORTERIOMessaging.MessageAdd("Fehler bei Datenvergleich zwischen Shapedaten aufgetreten", "TORTERIO.TORTERIOFdoConn.getShapeCompareDiff", Nothing, TORTERIOMessaging.MsgTypes.All, False, Nothing)
                         retVal = False
                     End If
@@ -439,6 +439,7 @@ Public Class TORTERIOFdoConn
             ' Only MgException is caught here. Any other exception leaves the method, and
             ' disposing the uncommitted transaction discards every mark drawn so far.
             TORTERIOMessaging.MessageAdd("unbekannter Fehler bei Zugriff auf Shape-abgeleitete Daten während Datenvergleich", "TORTERIO.TORTERIOFdoConn.getShapeGeoms", ex, TORTERIOMessaging.MsgTypes.All, False, Nothing)
+            retBool = False
         Finally
             If Not TrAct Is Nothing Then
                 TrAct.Dispose()
@@ -700,6 +701,7 @@ Public Class TORTERIOFdoConn
                         ' A failure while listing keeps the names gathered so far.
                         TORTERIOMessaging.MessageAdd("Fehler bei Ableitung der FDO-Datenstruktur", "TORTERIO.TORTERIOFdoConn.getShpDataFieldNames", ex, TORTERIOMessaging.MsgTypes.All, False, Nothing)
                     End Try
+                    featureReader.Close()
                 End If
             Catch ex As Exception
                 TORTERIOMessaging.MessageAdd("Fehler bei Analyse der Shape-Datenstruktur", "TORTERIO.TORTERIOFdoConn.getShpDataFieldNames", ex, TORTERIOMessaging.MsgTypes.All, False, Nothing)
@@ -1434,6 +1436,7 @@ Public Class TORTERIOFdoConn
                             End If
                         Next
                     End While
+                    IdReader.Close()
                 Catch ex As Exception
                     TORTERIOMessaging.MessageAdd2("Fehler bei Auswertung Daten", ex, TORTERIOMessaging.MsgTypes.All, False, Nothing)
                 End Try
@@ -1523,7 +1526,7 @@ Public Class TORTERIOFdoConn
                 Case "METER"
                     Return OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType.Meters
                 Case "CENTIMETER", "ZENTIMETER"
-                    Return OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType.Points
+                    Return OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType.Centimeters
                 Case "MILLIMETER"
                     Return OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType.Points
                 Case "POINT", "POINTS", "PUNKT"

@@ -507,11 +507,11 @@ Namespace TORTERIOFdoConn
                     Else
                         ldrMaxInd = FtrRdr.GetPropertyCount - 1
                         For lnIdx = 0 To ldrMaxInd
-                            lsFld = FtrRdr.GetPropertyName(lnIdx).ToUpper
-                            ' Only properties named in the compare list become columns, under
-                            ' their upper-cased names. Geometry properties are never added, and
+                            lsFld = FtrRdr.GetPropertyName(lnIdx)
+                            ' Only properties whose upper-cased name is in the compare list become
+                            ' columns, under their own names. Geometry properties are never added, and
                             ' types other than Double, Int32 and String are stored as text.
-                            If Array.IndexOf(RestrictedFieldNameArr, lsFld) >= 0 Then
+                            If Array.IndexOf(RestrictedFieldNameArr, lsFld.ToUpper) >= 0 Then
                                 Select Case FtrRdr.GetPropertyType(lsFld)
                                     Case MgPropertyType.Double
                                         ldtTable.Columns.Add(New Data.DataColumn(lsFld, GetType(Double), ""))
@@ -577,6 +577,7 @@ Namespace TORTERIOFdoConn
 
                 Catch exErr As Exception
                     TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Fehler in Datenauswertung", "TORTERIO.TORTERIOFdoConn.TORTERIOFdoCompare.createRowData", exErr, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
+                    createRowData = False
 
                 End Try
             End If

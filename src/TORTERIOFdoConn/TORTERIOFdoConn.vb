@@ -194,7 +194,7 @@ Public Class TORTERIOFdoConn
 
                 If CompareType = 1 Then
                     '' Datenvergleich
-                    If Not compareGeom(db, Shp1Table, Shp2Table, RasterExtents, RasterDist, CompareIDFieldArr) Then
+                    If getShapeCompareDiff AndAlso Not compareGeom(db, Shp1Table, Shp2Table, RasterExtents, RasterDist, CompareIDFieldArr) Then
                         TORTERIOMessaging.MessageAdd("Fehler bei Datenvergleich zwischen Shapedaten aufgetreten", "TORTERIO.TORTERIOFdoConn.getShapeCompareDiff", Nothing, TORTERIOMessaging.MsgTypes.ErrAll, False, Nothing)
                         getShapeCompareDiff = False
                     End If
@@ -562,6 +562,7 @@ Public Class TORTERIOFdoConn
 
         Catch ex As Global.OSGeo.MapGuide.MgException
             TORTERIOMessaging.MessageAdd("unbekannter Fehler bei Zugriff auf Shape-abgeleitete Daten während Datenvergleich", "TORTERIO.TORTERIOFdoConn.getShapeGeoms", ex, TORTERIOMessaging.MsgTypes.ErrAll, False, Nothing)
+            compareGeom = False
         Finally
             If Not AcTrMp Is Nothing Then
                 AcTrMp.Dispose()
@@ -927,6 +928,7 @@ Public Class TORTERIOFdoConn
                     Catch ex As Exception
                         TORTERIOMessaging.MessageAdd("Fehler bei Ableitung der FDO-Datenstruktur", "TORTERIO.TORTERIOFdoConn.getShpDataFieldNames", ex, TORTERIOMessaging.MsgTypes.ErrAll, False, Nothing)
                     End Try
+                    FeatSet.Close()
                 End If
 
             Catch ex As Exception
@@ -1035,7 +1037,7 @@ Public Class TORTERIOFdoConn
                                 If Not MyAcadPoly Is Nothing Then
                                     ExtStatus = False
 
-                                    If (Not ExtentsFilter.MinPoint = New Extents3d().MinPoint) AndAlso ExtentsFilter.MaxPoint = New Extents3d().MaxPoint Then
+                                    If Not (ExtentsFilter.MinPoint = New Extents3d().MinPoint AndAlso ExtentsFilter.MaxPoint = New Extents3d().MaxPoint) Then
                                         tmpAcadEnt = MyAcadPoly
                                         ' The feature is dropped when its bounding box lies wholly
                                         ' left of, below, right of or above the filter. A box that
@@ -1962,7 +1964,7 @@ Public Class TORTERIOFdoConn
             If tmpUnit = "METER" Then
                 getUnits = TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType.Meters
             ElseIf tmpUnit = "CENTIMETER" OrElse tmpUnit = "ZENTIMETER" Then
-                getUnits = TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType.Points
+                getUnits = TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType.Centimeters
             ElseIf tmpUnit = "MILLIMETER" Then
                 getUnits = TORTERIO.OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType.Points
             ElseIf tmpUnit = "POINT" OrElse tmpUnit = "POINTS" OrElse tmpUnit = "PUNKT" Then

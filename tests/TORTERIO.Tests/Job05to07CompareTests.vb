@@ -65,10 +65,11 @@ Public Class Job05to07CompareTests
             Select(Function(l) l.Trim.Split({" "c}, 2)(1)).ToArray
     End Function
 
-    Private Shared Sub OpenTwo(rows1 As Object()(), rows2 As Object()())
+    Private Shared Function OpenTwo(rows1 As Object()(), rows2 As Object()()) As String
         Dim dir As String = NewFolder()
         Host.Open({"--layer", "S1=" & WriteShp(Path.Combine(dir, "s1.shp"), rows1), "--layer", "S2=" & WriteShp(Path.Combine(dir, "s2.shp"), rows2)})
-    End Sub
+        Return dir
+    End Function
 
     Private Const Square As String = "POLYGON((0 0,10 0,10 10,0 10,0 0))"
 
@@ -221,6 +222,22 @@ Public Class Job05to07CompareTests
         Assert.True(ok)
         Assert.Equal({"DBPoint layer OOCFdoCompare_NoGeom_TORTERIOShpDiff_S2 (1,5,0)", "DBPoint layer OOCFdoCompare_NoGeom_TORTERIOShpDiff_S2 (3,5,0)",
                       "DBPoint layer OOCFdoCompare_DiffData_ (9,5,0)", "DBPoint layer OOCFdoCompare_NoGeom_TORTERIOShpDiff_S1 (11,5,0)"}, Marks())
+    End Sub
+
+    <Fact>
+    Public Sub Raster_OneShapeUnreadable_ReportedAndFalse_MPolygonsRemoved()
+        Dim dir As String = OpenTwo({New Object() {Square, 1, "a", 0.0}}, {New Object() {Square, 1, "a", 0.0}})
+        Dim ok As Boolean = True
+        Dim out As String = Drive("", Sub() ok = TORTERIOFdoConn.getShapeCompareDiff(),
+            Sub(f)
+                Check(f, "LST_FilesToHandle", "S1", "S2")
+                File.Delete(Path.Combine(dir, "s2.dbf"))
+                Answer({}, {}, 1, "TXT_CompareRaster_ExtentsMinX", "0", "TXT_CompareRaster_ExtentsMaxX", "10",
+                       "TXT_CompareRaster_ExtentsMinY", "5", "TXT_CompareRaster_ExtentsMaxY", "5", "TXT_CompareRaster_DistX", "5", "TXT_CompareRaster_DistY", "1")(f)
+            End Sub)
+        Assert.False(ok)
+        Assert.Contains("Fehler beim Einlesen der Shapeinformationen", out)
+        Assert.Empty(Marks())
     End Sub
 
     ''' <summary>A sample in a hole is not covered; one on the outline (here the right edge, where the crossing count
