@@ -692,7 +692,7 @@ Module AcadVersionSpecific
                                     ' (Point), 2 (LineString) and 3 (Polygon). Multi-geometries
                                     ' and all other types are reported as warnings and skipped.
                                     Select Case geom.GeometryType
-                                        Case 1
+                                        Case Global.OSGeo.MapGuide.MgGeometryType.Point
                                             ' GeomType chooses the output. 0 or 1 takes points. 0
                                             ' or 2 takes line strings and takes polygons as closed
                                             ' polylines. 3 takes polygons as MPolygons.
@@ -708,7 +708,7 @@ Module AcadVersionSpecific
                                                 End If
                                             End If
 
-                                        Case 2
+                                        Case Global.OSGeo.MapGuide.MgGeometryType.LineString
                                             If GeomType = 0 OrElse GeomType = 2 Then
                                                 Dim RoWAcadBuilder As New Autodesk.AutoCAD.DatabaseServices.Polyline
 
@@ -725,7 +725,7 @@ Module AcadVersionSpecific
                                                 End If
                                             End If
 
-                                        Case 3
+                                        Case Global.OSGeo.MapGuide.MgGeometryType.Polygon
                                             ' Only GeomType 3 builds MPolygons, because GeomType 0
                                             ' has already taken the polyline branch above.
                                             If GeomType = 0 OrElse GeomType = 2 Then
