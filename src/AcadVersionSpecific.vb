@@ -211,7 +211,7 @@ Friend Module AcadVersionSpecific
                                                     ' The date is copied field by field. Every part of a
                                                     ' DateTime fits a Short, since the year is at most
                                                     ' 9999.
-                                                    FdoDataRowProCol.Add(New MgDateTimeProperty(DataPropDef.Name, New MgDateTime(CShort(dtVal.Year), CShort(dtVal.Month), CShort(dtVal.Day), CShort(dtVal.Hour), CShort(dtVal.Minute), CShort(dtVal.Second), CInt(dtVal.Millisecond))))
+                                                    FdoDataRowProCol.Add(New MgDateTimeProperty(DataPropDef.Name, New MgDateTime(CShort(dtVal.Year), CShort(dtVal.Month), CShort(dtVal.Day), CShort(dtVal.Hour), CShort(dtVal.Minute), CShort(dtVal.Second), dtVal.Millisecond)))
                                                 Case MgPropertyType.Single
                                                     FdoDataRowProCol.Add(New MgSingleProperty(DataPropDef.Name, Single.Parse(PropValueStr)))
                                                 Case MgPropertyType.Double
@@ -520,9 +520,9 @@ Friend Module AcadVersionSpecific
                                             ' Only an exact MgCoordinateXY gets Z = 0. Every other
                                             ' coordinate kind is read with its own Z.
                                             If acadPnt.GetType.Equals(GetType(MgCoordinateXY)) Then
-                                                AcadEntSet.Add(New Autodesk.AutoCAD.DatabaseServices.DBPoint(New Point3d(CType(acadPnt, MgCoordinateXY).X, CType(acadPnt, MgCoordinateXY).Y, 0)))
+                                                AcadEntSet.Add(New Autodesk.AutoCAD.DatabaseServices.DBPoint(New Point3d(acadPnt.X, acadPnt.Y, 0)))
                                             Else
-                                                AcadEntSet.Add(New Autodesk.AutoCAD.DatabaseServices.DBPoint(New Point3d(CType(acadPnt, MgCoordinate).X, CType(acadPnt, MgCoordinate).Y, CType(acadPnt, MgCoordinate).Z)))
+                                                AcadEntSet.Add(New Autodesk.AutoCAD.DatabaseServices.DBPoint(New Point3d(acadPnt.X, acadPnt.Y, acadPnt.Z)))
                                             End If
                                         End If
                                     Case MgGeometryType.LineString
@@ -532,7 +532,7 @@ Friend Module AcadVersionSpecific
                                             Dim acadVertIter As MgCoordinateIterator = acadPolyLine.GetCoordinates
                                             While acadVertIter.MoveNext
                                                 Dim acadPnt As MgCoordinate = acadVertIter.GetCurrent
-                                                Dim pBuf As Point2d = New Point2d(CType(acadPnt, MgCoordinate).X, CType(acadPnt, MgCoordinate).Y)
+                                                Dim pBuf As Point2d = New Point2d(acadPnt.X, acadPnt.Y)
                                                 acadPLine.AddVertexAt(acadPLine.NumberOfVertices, pBuf, 0, 0, 0)
                                             End While
                                             ' Line strings with fewer than two vertices are
@@ -549,7 +549,7 @@ Friend Module AcadVersionSpecific
                                             Dim acadVertIter As MgCoordinateIterator = acadPolyLine.GetCoordinates
                                             While acadVertIter.MoveNext
                                                 Dim acadPnt As MgCoordinate = acadVertIter.GetCurrent
-                                                Dim pBuf As Point2d = New Point2d(CType(acadPnt, MgCoordinate).X, CType(acadPnt, MgCoordinate).Y)
+                                                Dim pBuf As Point2d = New Point2d(acadPnt.X, acadPnt.Y)
                                                 ' GetCoordinates streams the coordinates of all
                                                 ' rings one after another, and each ring repeats its
                                                 ' first coordinate at its end. Reaching the start
@@ -592,7 +592,7 @@ Friend Module AcadVersionSpecific
                                                     For IsletIdx As Integer = 0 To CType(geometry, MgPolygon).GetInteriorRingCount - 1
                                                         Dim AcadPLineInner As Polyline2d = Nothing
                                                         Try
-                                                            FdoPolyIter = CType(CType(geometry, MgPolygon).GetInteriorRing(IsletIdx), MgRing).Coordinates
+                                                            FdoPolyIter = CType(geometry, MgPolygon).GetInteriorRing(IsletIdx).Coordinates
                                                             AcadPLineInner = TORTERIOFdoConn.TORTERIOFdoConn.createPolyFromFdo(FdoPolyIter, True)
                                                             ' A hole that fails to convert is logged and left
                                                             ' out. The polygon is still returned with its
@@ -675,7 +675,7 @@ Friend Module AcadVersionSpecific
                                                 For IsletIdx As Integer = 0 To CType(geometry, MgPolygon).GetInteriorRingCount - 1
                                                     Dim AcadIslandPLine As Polyline2d = Nothing
                                                     Try
-                                                        FdoPolyIter = CType(CType(geometry, MgPolygon).GetInteriorRing(IsletIdx), MgRing).Coordinates
+                                                        FdoPolyIter = CType(geometry, MgPolygon).GetInteriorRing(IsletIdx).Coordinates
                                                         AcadIslandPLine = TORTERIOFdoConn.TORTERIOFdoConn.createPolyFromFdo(FdoPolyIter, True)
                                                         If AcadIslandPLine IsNot Nothing Then IslandPlines.Add(AcadIslandPLine) Else TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Error creating Island-Poly", "TORTERIO.TORTERIOFdoConn.convertFdoPolygonToAcadPolylines", Nothing, TORTERIOMessaging.MsgTypes.DevelopInfo, False, Nothing)
                                                     Catch ex As Exception

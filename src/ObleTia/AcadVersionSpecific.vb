@@ -603,7 +603,7 @@ Module AcadVersionSpecific
         ' The signed area is computed only when an orientation is requested. Its sign alone
         ' decides the vertex order.
         If calcClockWise <> 0 Then
-            Area = TORTERIO.TORTERIOAcadConn.MPolygon_TORTERIO.getArea(CType(AcadPLine, Autodesk.AutoCAD.DatabaseServices.Curve))
+            Area = TORTERIO.TORTERIOAcadConn.MPolygon_TORTERIO.getArea(AcadPLine)
         End If
 
         ' Forward order is kept for 0, for clockwise when Area is negative, and for
@@ -762,7 +762,7 @@ Module AcadVersionSpecific
                                             ElseIf GeomType = 3 Then
                                                 Dim IsIsland As Boolean = False
                                                 Dim AddPolygon As Autodesk.AutoCAD.DatabaseServices.MPolygon = Nothing
-                                                Dim enumer As Global.OSGeo.MapGuide.MgCoordinateIterator = CType(CType(geom, Global.OSGeo.MapGuide.MgPolygon).ExteriorRing, Global.OSGeo.MapGuide.MgRing).Coordinates
+                                                Dim enumer As Global.OSGeo.MapGuide.MgCoordinateIterator = CType(geom, Global.OSGeo.MapGuide.MgPolygon).ExteriorRing.Coordinates
                                                 ' If no outline polyline comes back, this polygon is
                                                 ' skipped without a message.
                                                 Dim AddPline As Autodesk.AutoCAD.DatabaseServices.Polyline2d = TORTERIOFdoConn.createPolyFromFdo(enumer, True)
@@ -783,7 +783,7 @@ Module AcadVersionSpecific
                                                             Dim Island As Autodesk.AutoCAD.DatabaseServices.Polyline2d = Nothing
 
                                                             Try
-                                                                enumer = CType(CType(geom, Global.OSGeo.MapGuide.MgPolygon).GetInteriorRing(aug), Global.OSGeo.MapGuide.MgRing).Coordinates
+                                                                enumer = CType(geom, Global.OSGeo.MapGuide.MgPolygon).GetInteriorRing(aug).Coordinates
                                                                 Island = TORTERIOFdoConn.createPolyFromFdo(enumer, True)
                                                                 AddPolygon.AppendLoopFromBoundary(Island, IsIsland, Tolerance)
                                                             Catch ex As Exception
@@ -885,7 +885,7 @@ Module AcadVersionSpecific
                                         Case Global.OSGeo.MapGuide.MgGeometryType.LineString
                                         Case Global.OSGeo.MapGuide.MgGeometryType.Polygon
                                             Dim AddPolygon As Autodesk.AutoCAD.DatabaseServices.Polyline2d = Nothing
-                                            Dim enumer As Global.OSGeo.MapGuide.MgCoordinateIterator = CType(CType(geom, Global.OSGeo.MapGuide.MgPolygon).ExteriorRing, Global.OSGeo.MapGuide.MgRing).Coordinates
+                                            Dim enumer As Global.OSGeo.MapGuide.MgCoordinateIterator = CType(geom, Global.OSGeo.MapGuide.MgPolygon).ExteriorRing.Coordinates
 
                                             '22.03.2011 --> Bulge in Polylinie enthalten.
                                             AddPolygon = TORTERIOFdoConn.createPolyFromFdo(enumer, True)
@@ -899,7 +899,7 @@ Module AcadVersionSpecific
                                                         Dim Island As Autodesk.AutoCAD.DatabaseServices.Polyline2d = Nothing
 
                                                         Try
-                                                            enumer = CType(CType(geom, Global.OSGeo.MapGuide.MgPolygon).GetInteriorRing(i), Global.OSGeo.MapGuide.MgRing).Coordinates
+                                                            enumer = CType(geom, Global.OSGeo.MapGuide.MgPolygon).GetInteriorRing(i).Coordinates
                                                             Island = TORTERIOFdoConn.createPolyFromFdo(enumer, True)
 
                                                             If Not Island Is Nothing Then
@@ -924,7 +924,7 @@ Module AcadVersionSpecific
                                             ' there are features.
                                             For i As Integer = 0 To MPolyg.Count - 1
                                                 Dim AddPolygon As Autodesk.AutoCAD.DatabaseServices.Polyline2d = Nothing
-                                                Dim enumer As Global.OSGeo.MapGuide.MgCoordinateIterator = CType(MPolyg.GetPolygon(i).ExteriorRing, Global.OSGeo.MapGuide.MgRing).Coordinates
+                                                Dim enumer As Global.OSGeo.MapGuide.MgCoordinateIterator = MPolyg.GetPolygon(i).ExteriorRing.Coordinates
 
                                                 '22.03.2011 --> Bulge in Polylinie enthalten.
                                                 AddPolygon = TORTERIOFdoConn.createPolyFromFdo(enumer, True)
@@ -938,7 +938,7 @@ Module AcadVersionSpecific
                                                             Dim Island As Autodesk.AutoCAD.DatabaseServices.Polyline2d = Nothing
 
                                                             Try
-                                                                enumer = CType(MPolyg.GetPolygon(i).GetInteriorRing(j), Global.OSGeo.MapGuide.MgRing).Coordinates
+                                                                enumer = MPolyg.GetPolygon(i).GetInteriorRing(j).Coordinates
                                                                 Island = TORTERIOFdoConn.createPolyFromFdo(enumer, True)
 
                                                                 If Not Island Is Nothing Then
