@@ -577,7 +577,7 @@ Friend Module AcadVersionSpecific
                                             ' are dropped, here and when a ring closes.
                                             If acadPLine IsNot Nothing AndAlso acadPLine.NumberOfVertices > 1 Then AcadEntSet.Add(acadPLine)
                                         ElseIf GeomType = 3 Then
-                                            Dim ConvertWorkedOk As Boolean = False
+                                            Dim ExcludeCrossing As Boolean = False
                                             Dim MPoly As MPolygon = Nothing
                                             Dim FdoPolyIter As MgCoordinateIterator = CType(geometry, MgPolygon).ExteriorRing.Coordinates
                                             Dim OutlinePLine As Polyline2d = TORTERIOFdoConn.TORTERIOFdoConn.createPolyFromFdo(FdoPolyIter, True)
@@ -586,7 +586,7 @@ Friend Module AcadVersionSpecific
                                                 ' Tolerance is handed to AppendLoopFromBoundary for
                                                 ' every loop. The exterior ring is appended first,
                                                 ' then the interior rings in their stored order.
-                                                MPoly.AppendLoopFromBoundary(OutlinePLine, ConvertWorkedOk, Tolerance)
+                                                MPoly.AppendLoopFromBoundary(OutlinePLine, ExcludeCrossing, Tolerance)
                                                 OutlinePLine.Dispose()
                                                 If CType(geometry, MgPolygon).GetInteriorRingCount > 0 Then
                                                     For IsletIdx As Integer = 0 To CType(geometry, MgPolygon).GetInteriorRingCount - 1
@@ -597,7 +597,7 @@ Friend Module AcadVersionSpecific
                                                             ' A hole that fails to convert is logged and left
                                                             ' out. The polygon is still returned with its
                                                             ' remaining loops.
-                                                            MPoly.AppendLoopFromBoundary(AcadPLineInner, ConvertWorkedOk, Tolerance)
+                                                            MPoly.AppendLoopFromBoundary(AcadPLineInner, ExcludeCrossing, Tolerance)
                                                         Catch ex As Exception
                                                             TORTERIOTools.TORTERIOMessaging.MessageAdd("Error creating IsLand in MPolygon", "TORTERIO.TORTERIOFdoConn.convertFdoGeomToAcadGeom", Nothing, TORTERIOMessaging.MsgTypes.DevelopInfo, False, Nothing)
                                                         Finally

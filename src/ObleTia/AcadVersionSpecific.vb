@@ -760,7 +760,7 @@ Module AcadVersionSpecific
                                                     retVal.Add(RoWAcadBuilder)
                                                 End If
                                             ElseIf GeomType = 3 Then
-                                                Dim IsIsland As Boolean = False
+                                                Dim ExcludeCrossing As Boolean = False
                                                 Dim AddPolygon As Autodesk.AutoCAD.DatabaseServices.MPolygon = Nothing
                                                 Dim enumer As Global.OSGeo.MapGuide.MgCoordinateIterator = CType(geom, Global.OSGeo.MapGuide.MgPolygon).ExteriorRing.Coordinates
                                                 ' If no outline polyline comes back, this polygon is
@@ -771,10 +771,10 @@ Module AcadVersionSpecific
 
                                                 If Not AddPline Is Nothing Then
                                                     AddPolygon = New Autodesk.AutoCAD.DatabaseServices.MPolygon
-                                                    ' IsIsland stays False for every loop, the interior
+                                                    ' ExcludeCrossing stays False for every loop, the interior
                                                     ' rings included. Tolerance is passed unchanged to
                                                     ' each append.
-                                                    AddPolygon.AppendLoopFromBoundary(AddPline, IsIsland, Tolerance)
+                                                    AddPolygon.AppendLoopFromBoundary(AddPline, ExcludeCrossing, Tolerance)
                                                     AddPline.Dispose()
 
                                                     'Analog innenliegende Bögen generieren....
@@ -785,7 +785,7 @@ Module AcadVersionSpecific
                                                             Try
                                                                 enumer = CType(geom, Global.OSGeo.MapGuide.MgPolygon).GetInteriorRing(aug).Coordinates
                                                                 Island = TORTERIOFdoConn.createPolyFromFdo(enumer, True)
-                                                                AddPolygon.AppendLoopFromBoundary(Island, IsIsland, Tolerance)
+                                                                AddPolygon.AppendLoopFromBoundary(Island, ExcludeCrossing, Tolerance)
                                                             Catch ex As Exception
                                                                 ' A failing island is reported as a warning, the
                                                                 ' remaining islands are still appended, and the
