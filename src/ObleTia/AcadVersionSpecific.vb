@@ -710,18 +710,18 @@ Module AcadVersionSpecific
 
                                         Case Global.OSGeo.MapGuide.MgGeometryType.LineString
                                             If GeomType = 0 OrElse GeomType = 2 Then
-                                                Dim RoWAcadBuilder As New Autodesk.AutoCAD.DatabaseServices.Polyline
+                                                Dim AcadPLine As New Autodesk.AutoCAD.DatabaseServices.Polyline
 
                                                 Dim linString As Global.OSGeo.MapGuide.MgCoordinateIterator = CType(geom, Global.OSGeo.MapGuide.MgLineString).GetCoordinates()
                                                 While linString.MoveNext()
                                                     Dim curPoint As Global.OSGeo.MapGuide.MgCoordinate = linString.GetCurrent
                                                     Dim acadP As New Autodesk.AutoCAD.Geometry.Point2d(curPoint.X, curPoint.Y)
-                                                    RoWAcadBuilder.AddVertexAt(RoWAcadBuilder.NumberOfVertices, acadP, 0.0, 0.0, 0.0)
+                                                    AcadPLine.AddVertexAt(AcadPLine.NumberOfVertices, acadP, 0.0, 0.0, 0.0)
                                                 End While
                                                 ' Line strings with fewer than two vertices are not
                                                 ' returned.
-                                                If Not RoWAcadBuilder Is Nothing AndAlso RoWAcadBuilder.NumberOfVertices > 1 Then
-                                                    retVal.Add(RoWAcadBuilder)
+                                                If Not AcadPLine Is Nothing AndAlso AcadPLine.NumberOfVertices > 1 Then
+                                                    retVal.Add(AcadPLine)
                                                 End If
                                             End If
 
@@ -729,7 +729,7 @@ Module AcadVersionSpecific
                                             ' Only GeomType 3 builds MPolygons, because GeomType 0
                                             ' has already taken the polyline branch above.
                                             If GeomType = 0 OrElse GeomType = 2 Then
-                                                Dim RoWAcadBuilder As Autodesk.AutoCAD.DatabaseServices.Polyline = Nothing
+                                                Dim AcadPLine As Autodesk.AutoCAD.DatabaseServices.Polyline = Nothing
 
                                                 ' The splitting below reads exterior and interior
                                                 ' rings as one coordinate stream. A ring ends when a
@@ -742,22 +742,22 @@ Module AcadVersionSpecific
                                                 While linString.MoveNext()
                                                     Dim curPoint As Global.OSGeo.MapGuide.MgCoordinate = linString.GetCurrent
                                                     Dim acadP As New Autodesk.AutoCAD.Geometry.Point2d(curPoint.X, curPoint.Y)
-                                                    If Not RoWAcadBuilder Is Nothing AndAlso acadP = CurrentPolygonPoint Then
-                                                        If Not RoWAcadBuilder Is Nothing AndAlso RoWAcadBuilder.NumberOfVertices > 1 Then
-                                                            retVal.Add(RoWAcadBuilder)
+                                                    If Not AcadPLine Is Nothing AndAlso acadP = CurrentPolygonPoint Then
+                                                        If Not AcadPLine Is Nothing AndAlso AcadPLine.NumberOfVertices > 1 Then
+                                                            retVal.Add(AcadPLine)
                                                         End If
-                                                        RoWAcadBuilder = Nothing
+                                                        AcadPLine = Nothing
                                                     Else
-                                                        If RoWAcadBuilder Is Nothing Then
-                                                            RoWAcadBuilder = New Autodesk.AutoCAD.DatabaseServices.Polyline
-                                                            RoWAcadBuilder.Closed = True
+                                                        If AcadPLine Is Nothing Then
+                                                            AcadPLine = New Autodesk.AutoCAD.DatabaseServices.Polyline
+                                                            AcadPLine.Closed = True
                                                             CurrentPolygonPoint = acadP
                                                         End If
-                                                        RoWAcadBuilder.AddVertexAt(RoWAcadBuilder.NumberOfVertices, acadP, 0.0, 0.0, 0.0)
+                                                        AcadPLine.AddVertexAt(AcadPLine.NumberOfVertices, acadP, 0.0, 0.0, 0.0)
                                                     End If
                                                 End While
-                                                If Not RoWAcadBuilder Is Nothing AndAlso RoWAcadBuilder.NumberOfVertices > 1 Then
-                                                    retVal.Add(RoWAcadBuilder)
+                                                If Not AcadPLine Is Nothing AndAlso AcadPLine.NumberOfVertices > 1 Then
+                                                    retVal.Add(AcadPLine)
                                                 End If
                                             ElseIf GeomType = 3 Then
                                                 Dim ExcludeCrossing As Boolean = False
