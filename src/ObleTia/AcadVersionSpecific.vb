@@ -1140,12 +1140,12 @@ Module AcadVersionSpecific
                         LayDefAreaRule.Item = BasicFillType
 
                         ' Add the areaRule to an AreaTypeStyle
-                        Dim LayDefAreaTyleStyle As New OSGeo.MapGuide.Schema.LayerDefinition.AreaTypeStyleType()
-                        LayDefAreaTyleStyle.AreaRule = {LayDefAreaRule}
+                        Dim LayDefAreaTypeStyle As New OSGeo.MapGuide.Schema.LayerDefinition.AreaTypeStyleType()
+                        LayDefAreaTypeStyle.AreaRule = {LayDefAreaRule}
 
                         ' Add the AreaTypeStyle to a VectorScaleRange
                         Dim LayDefVectorScaleRange As New OSGeo.MapGuide.Schema.LayerDefinition.VectorScaleRangeType()
-                        LayDefVectorScaleRange.Items = {LayDefAreaTyleStyle}
+                        LayDefVectorScaleRange.Items = {LayDefAreaTypeStyle}
 
                         ' Add the VectorScaleRange to a new VectorLayerDefinition.
                         Dim LayDefVectorLayerDef As New OSGeo.MapGuide.Schema.LayerDefinition.VectorLayerDefinitionType()
@@ -1438,7 +1438,7 @@ Module AcadVersionSpecific
     ''' Objekt wird als DWG Farbe betrachtet und in Fdo-Farbe gewandelt  </param>
     Public Function makeDefaultStyleForSurface(ByVal defaultColor As Global.OSGeo.MapGuide.MgColor, ByVal LineWeightUnit As OSGeo.MapGuide.Schema.LayerDefinition.LengthUnitType) As OSGeo.MapGuide.Schema.LayerDefinition.VectorLayerDefinitionType
         Dim layer As New OSGeo.MapGuide.Schema.LayerDefinition.VectorLayerDefinitionType
-        Dim ruleNav As OSGeo.MapGuide.Schema.LayerDefinition.AreaRuleType
+        Dim areaRule As OSGeo.MapGuide.Schema.LayerDefinition.AreaRuleType
 
         'Polygon Variablen erstellung und beschreibung aus dem defaultcolor
         Dim fill As OSGeo.MapGuide.Schema.LayerDefinition.FillType = createFillType(defaultColor.Color, "FF000000", "Solid")
@@ -1448,13 +1448,13 @@ Module AcadVersionSpecific
         Dim areaFill As New OSGeo.MapGuide.Schema.LayerDefinition.AreaSymbolizationFillType
         areaFill.Fill = fill
         areaFill.Stroke = stroke
-        ruleNav = createAreaRule(fill, stroke, "", "")
+        areaRule = createAreaRule(fill, stroke, "", "")
 
 
 
         ' Add the areaRule to an AreaTypeStyle
         Dim tsa As New OSGeo.MapGuide.Schema.LayerDefinition.AreaTypeStyleType()
-        tsa.AreaRule = {ruleNav}
+        tsa.AreaRule = {areaRule}
 
         ' Add the AreaTypeStyle to a VectorScaleRange
         Dim vsr As New OSGeo.MapGuide.Schema.LayerDefinition.VectorScaleRangeType()
@@ -1518,17 +1518,17 @@ Module AcadVersionSpecific
         buildRules.Item = ruleSymb
 
         'Eintragen..
-        Dim ruleNav As New OSGeo.MapGuide.Schema.LayerDefinition.PointRuleType
-        ruleNav.LegendLabel = ""
-        ruleNav.Item = buildRules
+        Dim pointRule As New OSGeo.MapGuide.Schema.LayerDefinition.PointRuleType
+        pointRule.LegendLabel = ""
+        pointRule.Item = buildRules
 
 
-        ' Add the ruleNav to a PointTypeStyle
+        ' Add the pointRule to a PointTypeStyle
         Dim tsp As New OSGeo.MapGuide.Schema.LayerDefinition.PointTypeStyleType
         ' DisplayAsText False draws the marker rather than a text label.
         tsp.DisplayAsText = False
         tsp.AllowOverpost = False
-        tsp.PointRule = {ruleNav}
+        tsp.PointRule = {pointRule}
 
         ' Add the PointTypeStyle to a VectorScaleRange
         Dim vsr As New OSGeo.MapGuide.Schema.LayerDefinition.VectorScaleRangeType()
