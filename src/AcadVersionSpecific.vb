@@ -500,10 +500,10 @@ Friend Module AcadVersionSpecific
         Dim AcadEntSet As DBObjectCollection = Nothing
         Try
             If FdoSelSet IsNot Nothing Then
-                Dim FdoOpts As MgSelectionBase = TryCast(FdoSelSet, MgSelectionBase)
-                If FdoOpts IsNot Nothing Then
-                    For Each FdoLayerTmp As MgLayerBase In FdoOpts.GetLayers
-                        Dim FdoFeatReaderTmp As MgFeatureReader = FdoOpts.GetSelectedFeatures(FdoLayerTmp, FdoLayerTmp.FeatureClassName, False)
+                Dim FdoSelection As MgSelectionBase = TryCast(FdoSelSet, MgSelectionBase)
+                If FdoSelection IsNot Nothing Then
+                    For Each FdoLayerTmp As MgLayerBase In FdoSelection.GetLayers
+                        Dim FdoFeatReaderTmp As MgFeatureReader = FdoSelection.GetSelectedFeatures(FdoLayerTmp, FdoLayerTmp.FeatureClassName, False)
                         Dim geometryProp As String = FdoLayerTmp.GetClassDefinition.DefaultGeometryPropertyName
                         ' Layers without a default geometry property are skipped.
                         If String.IsNullOrEmpty(geometryProp) Then FdoFeatReaderTmp.Close() : Continue For
@@ -528,8 +528,8 @@ Friend Module AcadVersionSpecific
                                     Case MgGeometryType.LineString
                                         If GeomType = 0 OrElse GeomType = 2 Then
                                             Dim acadPLine As New Polyline
-                                            Dim acadPolyLine As MgLineString = CType(geometry, MgLineString)
-                                            Dim acadVertIter As MgCoordinateIterator = acadPolyLine.GetCoordinates
+                                            Dim FdoLineString As MgLineString = CType(geometry, MgLineString)
+                                            Dim acadVertIter As MgCoordinateIterator = FdoLineString.GetCoordinates
                                             While acadVertIter.MoveNext
                                                 Dim acadPnt As MgCoordinate = acadVertIter.GetCurrent
                                                 Dim pBuf As Point2d = New Point2d(acadPnt.X, acadPnt.Y)
@@ -544,9 +544,9 @@ Friend Module AcadVersionSpecific
                                         ' polyline, and holes are not marked as such.
                                         If GeomType = 0 OrElse GeomType = 2 Then
                                             Dim acadPLine As Polyline = Nothing
-                                            Dim acadPolyLine As MgPolygon = CType(geometry, MgPolygon)
+                                            Dim FdoPolygon As MgPolygon = CType(geometry, MgPolygon)
                                             Dim acadPLineStartPnt As Point2d
-                                            Dim acadVertIter As MgCoordinateIterator = acadPolyLine.GetCoordinates
+                                            Dim acadVertIter As MgCoordinateIterator = FdoPolygon.GetCoordinates
                                             While acadVertIter.MoveNext
                                                 Dim acadPnt As MgCoordinate = acadVertIter.GetCurrent
                                                 Dim pBuf As Point2d = New Point2d(acadPnt.X, acadPnt.Y)
@@ -648,10 +648,10 @@ Friend Module AcadVersionSpecific
         AcadEntSet.Add(IslandPlines)
         Try
             If FdoSelSet IsNot Nothing Then
-                Dim FdoOpts As MgSelectionBase = TryCast(FdoSelSet, MgSelectionBase)
-                If FdoOpts IsNot Nothing Then
-                    For Each FdoLayerTmp As MgLayerBase In FdoOpts.GetLayers
-                        Dim FdoFeatReaderTmp As MgFeatureReader = FdoOpts.GetSelectedFeatures(FdoLayerTmp, FdoLayerTmp.FeatureClassName, False)
+                Dim FdoSelection As MgSelectionBase = TryCast(FdoSelSet, MgSelectionBase)
+                If FdoSelection IsNot Nothing Then
+                    For Each FdoLayerTmp As MgLayerBase In FdoSelection.GetLayers
+                        Dim FdoFeatReaderTmp As MgFeatureReader = FdoSelection.GetSelectedFeatures(FdoLayerTmp, FdoLayerTmp.FeatureClassName, False)
                         Dim geometryProp As String = FdoLayerTmp.GetClassDefinition.DefaultGeometryPropertyName
                         If String.IsNullOrEmpty(geometryProp) Then FdoFeatReaderTmp.Close() : Continue For
                         While FdoFeatReaderTmp.ReadNext
