@@ -832,7 +832,7 @@ Public Class TORTERIOFdoConn
         ' analyse polygons and interiours
         Dim retVal As Boolean = True
         Try
-            Dim coordinateIterator As MgCoordinateIterator = DirectCast(DirectCast(Geom, MgPolygon).ExteriorRing, MgRing).Coordinates
+            Dim coordinateIterator As MgCoordinateIterator = DirectCast(Geom, MgPolygon).ExteriorRing.Coordinates
             Dim AcadPoly As Entity = Nothing
 
             ' The exterior ring is always drawn as a Polyline2d first. Its extents drive the
@@ -843,7 +843,7 @@ Public Class TORTERIOFdoConn
                 ' An ExtentsFilter equal to a freshly constructed Extents3d means no filtering.
                 If Not (ExtentsFilter.MinPoint = (New Extents3d).MinPoint AndAlso
                     ExtentsFilter.MaxPoint = (New Extents3d).MaxPoint) Then
-                    Dim AcadPoly2dExt As Extents3d = TORTERIOAcTools.getAcadOrigExtents3D(DirectCast(AcadPoly2d, Entity))
+                    Dim AcadPoly2dExt As Extents3d = TORTERIOAcTools.getAcadOrigExtents3D(AcadPoly2d)
                     ' Only polygons whose extents lie completely outside the filter are dropped;
                     ' touching or overlapping ones are kept.
                     If AcadPoly2dExt.MaxPoint.X < ExtentsFilter.MinPoint.X Then
@@ -870,7 +870,7 @@ Public Class TORTERIOFdoConn
                                     If Not LayerGeomIslandsID.IsValid Then
                                         LayerGeomIslandsID = TORTERIOAcTools.createLayer(TrAct, ModSp.Database, ShapeLayerPrefix & ShpName & "_Inseln", 7, -1, 0.0, "", True, True, 0)
                                     End If
-                                    coordinateIterator = (DirectCast(DirectCast(Geom, MgPolygon).GetInteriorRing(PolyInteriorRingCnt), MgRing)).Coordinates
+                                    coordinateIterator = DirectCast(Geom, MgPolygon).GetInteriorRing(PolyInteriorRingCnt).Coordinates
                                     AcadPoly = createPolyFromFdo(coordinateIterator, True, TrAct, ModSp, LayerGeomIslandsID)
                                     If Not AcadPoly Is Nothing Then
                                         createRowData(DestTable, FtrRdr, AcadPoly, ShpName, True)
@@ -892,7 +892,7 @@ Public Class TORTERIOFdoConn
                             AcadPoly2d.Erase()
                             AcadPoly2d.Dispose()
                             For PolyInteriorRingCnt As Integer = 0 To DirectCast(Geom, MgPolygon).InteriorRingCount - 1
-                                coordinateIterator = (DirectCast(DirectCast(Geom, MgPolygon).GetInteriorRing(PolyInteriorRingCnt), MgRing)).Coordinates
+                                coordinateIterator = DirectCast(Geom, MgPolygon).GetInteriorRing(PolyInteriorRingCnt).Coordinates
                                 Dim AcadPoly2d_Hole As Polyline2d = createPolyFromFdo(coordinateIterator, True, TrAct, ModSp, LayerGeomID)
                                 If Not AcadPoly2d_Hole Is Nothing Then
                                     AcadMPoly.AppendLoopFromBoundary(AcadPoly2d_Hole, False, pTolerance)
