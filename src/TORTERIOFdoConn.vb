@@ -1507,13 +1507,11 @@ Public Class TORTERIOFdoConn
             Return Hex(LineColor)
         End Function
         Friend Function getLineType() As String
-            Dim retLineType As String = "Solid"
             ' Solid, Continuous and Ausgezogen in any casing map to Solid; any other name is
             ' passed through unchanged.
             If LineType.ToUpper = "SOLID" OrElse LineType.ToUpper = "CONTINUOUS" OrElse LineType.ToUpper = "AUSGEZOGEN" Then
                 Return "Solid"
             End If
-            retLineType = LineType
             Return LineType
         End Function
         Friend Function getLineWeight() As String
