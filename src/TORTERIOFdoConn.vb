@@ -390,12 +390,12 @@ Public Class TORTERIOFdoConn
             ' 0.
             For ziel_yi As Double = RasterExtents.MinPoint.Y To RasterExtents.MaxPoint.Y Step RasterDist.Y
                 For ziel_xi As Double = RasterExtents.MinPoint.X To RasterExtents.MaxPoint.X Step RasterDist.X
-                    Dim AcadEntStrtPnts As New Point3d(ziel_xi, ziel_yi, 0.0)
+                    Dim SearchPnt As New Point3d(ziel_xi, ziel_yi, 0.0)
 
                     ' Each sample is located independently in both tables with the fixed
                     ' pTolerance, not the user's tolerance.
-                    Dim row1 As DataRow = findPolyInTable(TrAct, AcadDoc.Database, ShpTable1, AcadEntStrtPnts, pTolerance)
-                    Dim row2 As DataRow = findPolyInTable(TrAct, AcadDoc.Database, ShpTable2, AcadEntStrtPnts, pTolerance)
+                    Dim row1 As DataRow = findPolyInTable(TrAct, AcadDoc.Database, ShpTable1, SearchPnt, pTolerance)
+                    Dim row2 As DataRow = findPolyInTable(TrAct, AcadDoc.Database, ShpTable2, SearchPnt, pTolerance)
                     ' A sample inside a polygon of both datasets is marked only when ID fields are
                     ' given and one of them differs. Values are compared as text, so 1 and "1"
                     ' count as equal, and blank field names are skipped.
@@ -413,7 +413,7 @@ Public Class TORTERIOFdoConn
                                 End If
                             Next
                             If CompRes = False Then
-                                drawErrMark(TrAct, ModSp, AcadEntStrtPnts, ShapeDiffDataID)
+                                drawErrMark(TrAct, ModSp, SearchPnt, ShapeDiffDataID)
                                 CompErrGeom += 1
                             End If
                         End If
@@ -421,11 +421,11 @@ Public Class TORTERIOFdoConn
                         ' Beide Shapes Außerhalb
                     ElseIf row1 Is Nothing Then
                         ' Keine Fläche aus Shape 1 am Rasterpunkt
-                        drawErrMark(TrAct, ModSp, AcadEntStrtPnts, ShapeNoGeomID1)
+                        drawErrMark(TrAct, ModSp, SearchPnt, ShapeNoGeomID1)
                         CompErrGeom += 1
                     ElseIf row2 Is Nothing Then
                         ' Keine Fläche aus Shape 2 am Rasterpunkt
-                        drawErrMark(TrAct, ModSp, AcadEntStrtPnts, ShapeNoGeomID2)
+                        drawErrMark(TrAct, ModSp, SearchPnt, ShapeNoGeomID2)
                         CompErrGeom += 1
                     End If
                     CompCount += 1
