@@ -211,13 +211,12 @@ Public Class TORTERIOFdoCompare
             Dim RetVal As Double = Double.MaxValue
             'Extents (Rechtecksfeld in dem das Objekt liegt)
             'und Schwerpunkt des Objekts muss im Feld der jeweils anderen Variante liegen
-            Dim ToleranceExtents As Double = ExtentsTolerance
             Dim ext1 As Double = Geom.Extents.MinPoint.DistanceTo(pExtents.MinPoint)
-            If ext1 <= ToleranceExtents Then
+            If ext1 <= ExtentsTolerance Then
                 Dim ext2 As Double = Geom.Extents.MaxPoint.DistanceTo(pExtents.MaxPoint)
-                If ext2 <= ToleranceExtents Then
+                If ext2 <= ExtentsTolerance Then
                     Dim ext3 As Double = Center2D.DistanceTo(Geom.Center2D)
-                    If ext3 <= ToleranceExtents Then
+                    If ext3 <= ExtentsTolerance Then
                         ' A lower score is a better match. Example: min corners 0.3 apart, max
                         ' corners 0.4 and centres 0.1 with a tolerance of 0.5 each pass, and the
                         ' score is 0.8.
@@ -242,15 +241,13 @@ Public Class TORTERIOFdoCompare
         Dim RetValGeom2 As DataTable = Nothing
 
         Dim RetVal As Boolean = (Not (pMap Is Nothing))
-        ' This is the same array object as CompareFieldArr, not a copy, so the caller's field
-        ' names are upper-cased in place.
-        Dim CompareFieldArrUpper As String() = CompareFieldArr
+        ' The field names are upper-cased in place, so the caller's array changes too.
 
         'Feldnamen auf UPPER wandeln
-        If Not (CompareFieldArrUpper Is Nothing) Then
-            If Not (CompareFieldArrUpper.GetUpperBound(0) < 0) Then
-                For i As Integer = 0 To CompareFieldArrUpper.GetUpperBound(0)
-                    CompareFieldArrUpper(i) = CompareFieldArrUpper(i).ToUpper
+        If Not (CompareFieldArr Is Nothing) Then
+            If Not (CompareFieldArr.GetUpperBound(0) < 0) Then
+                For i As Integer = 0 To CompareFieldArr.GetUpperBound(0)
+                    CompareFieldArr(i) = CompareFieldArr(i).ToUpper
                 Next
             End If
         End If
@@ -260,13 +257,13 @@ Public Class TORTERIOFdoCompare
 
         If RetVal = True Then
             TORTERIO.TORTERIOAcadConn.TORTERIOAcConn.AcSendMessage(vbNewLine & "Einlesen der Shapeinformationen aus " & ShpName1, True, True, True)
-            RetValGeom1 = getShapeGeoms(AcadDoc, pMap, ShpName1, CompareFieldArrUpper, Tolerance)
+            RetValGeom1 = getShapeGeoms(AcadDoc, pMap, ShpName1, CompareFieldArr, Tolerance)
             RetVal = ((Not (RetValGeom1 Is Nothing)) AndAlso (RetValGeom1.Rows.Count > 0))
         End If
 
         If RetVal = True Then
             TORTERIO.TORTERIOAcadConn.TORTERIOAcConn.AcSendMessage(vbNewLine & "Einlesen der Shapeinformationen aus " & ShpName2, True, True, True)
-            RetValGeom2 = getShapeGeoms(AcadDoc, pMap, ShpName2, CompareFieldArrUpper, Tolerance)
+            RetValGeom2 = getShapeGeoms(AcadDoc, pMap, ShpName2, CompareFieldArr, Tolerance)
             RetVal = ((Not (RetValGeom2 Is Nothing)) AndAlso (RetValGeom2.Rows.Count > 0))
         End If
 
