@@ -191,16 +191,16 @@ Namespace TORTERIOFdoConn
 
                                     ' Only the exterior ring is taken, so polygon holes take no
                                     ' part in matching or vertex comparison. The type code passed
-                                    ' here is what createAcadGeom reads: 3 draws a closed
-                                    ' polyline, 2 an open one.
-                                    Dim Ent As FdoCompareGeom = New FdoCompareGeom(CType(pol.ExteriorRing, MgRing).Coordinates, 3, True, pol.GetLength, pol.GetArea, Tolerance)
+                                    ' here is what createAcadGeom reads: Polygon draws a closed
+                                    ' polyline, LineString an open one.
+                                    Dim Ent As FdoCompareGeom = New FdoCompareGeom(pol.ExteriorRing.Coordinates, MgGeometryType.Polygon, True, pol.GetLength, pol.GetArea, Tolerance)
                                     If Not (Ent Is Nothing) Then createRowData(resdt, loFeatureReader, Ent, ShpName) Else TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Error getting vertizes from Fdo-Object", "TORTERIO.TORTERIOFdoConn.TORTERIOFdoConn.getShapeGeoms", Nothing, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
                                 Case MgGeometryType.LineString
                                     Dim lin As MgLineString = CType(geom, MgLineString)
 
-                                    ' Closed line strings still get type 2, so createAcadGeom
+                                    ' Closed line strings still get type LineString, so createAcadGeom
                                     ' draws them as open polylines.
-                                    Dim Ent As FdoCompareGeom = New FdoCompareGeom(lin.GetCoordinates, 2, lin.IsClosed, lin.GetLength, 0, Tolerance)
+                                    Dim Ent As FdoCompareGeom = New FdoCompareGeom(lin.GetCoordinates, MgGeometryType.LineString, lin.IsClosed, lin.GetLength, 0, Tolerance)
                                     If Not (Ent Is Nothing) Then createRowData(resdt, loFeatureReader, Ent, ShpName) Else TORTERIO.TORTERIOTools.TORTERIOMessaging.MessageAdd("Error getting vertizes from Fdo-Object", "TORTERIO.TORTERIOFdoConn.TORTERIOFdoConn.getShapeGeoms", Nothing, TORTERIO.TORTERIOTools.TORTERIOMessaging.MsgTypes.All, False, Nothing)
                                 Case MgGeometryType.Point
                                     Dim Ent As FdoCompareGeom = New FdoCompareGeom(CType(geom, MgPoint).Coordinate, Tolerance)
@@ -643,9 +643,9 @@ Namespace TORTERIOFdoConn
             Friend Function createAcadGeom() As Autodesk.AutoCAD.DatabaseServices.Entity
                 createAcadGeom = Nothing
 
-                ' Type 1 is drawn as a point at the first vertex. Every other type becomes a
-                ' polyline in plan with Z dropped, closed only for type 3.
-                If pGeomType = 1 Then
+                ' Type Point is drawn as a point at the first vertex. Every other type becomes a
+                ' polyline in plan with Z dropped, closed only for type Polygon.
+                If pGeomType = MgGeometryType.Point Then
                     'return point
                     createAcadGeom = New Autodesk.AutoCAD.DatabaseServices.DBPoint(pPntColl(0))
 
@@ -654,7 +654,7 @@ Namespace TORTERIOFdoConn
                     For lnCnt As Integer = 0 To pPntColl.Count - 1
                         lPolyline.AddVertexAt(lnCnt, New Autodesk.AutoCAD.Geometry.Point2d(pPntColl(lnCnt).X, pPntColl(lnCnt).Y), 0, 0, 0)
                     Next
-                    If pGeomType = 3 Then lPolyline.Closed = True
+                    If pGeomType = MgGeometryType.Polygon Then lPolyline.Closed = True
                     createAcadGeom = lPolyline
                 End If
             End Function
