@@ -133,7 +133,7 @@ Public Class TORTERIOFdoConn
         Dim Shp2Table As DataTable
         Dim RasterExtents As Autodesk.AutoCAD.DatabaseServices.Extents3d
         Dim RasterDist As Autodesk.AutoCAD.Geometry.Vector3d
-        Dim TypeOfArray As Type
+        Dim AcPolyType As Type
 
         MyCurMap = AcMapMap.GetCurrentMap
         ' This start value doubles as the map check. Without a map the dialog still opens, but the
@@ -168,20 +168,20 @@ Public Class TORTERIOFdoConn
                 If getShapeCompareDiff Then
                     '' Shape fuer Vergleichszwecke einlesen
                     '' Feature Class bestimmen
-                    TypeOfArray = GetType(Polyline2d)
+                    AcPolyType = GetType(Polyline2d)
                     ' The raster comparison tests points inside MPolygons in findPolyInTable, so
                     ' type 1 must read MPolygons; other types read Polyline2d.
-                    If CompareType = 1 Then TypeOfArray = GetType(MPolygon)
+                    If CompareType = 1 Then AcPolyType = GetType(MPolygon)
 
                     AcSendMessage(vbNewLine & "Einlesen der Shapeinformationen aus " & ShapeName1, True, False, True)
                     ' The key field text doubles as the list of attribute columns to import.
                     ' Fields are imported only when keys were given, so a table without keys
                     ' carries just the geometry columns. Both shapes use the same layer prefix and
                     ' RasterExtents as filter.
-                    Shp1Table = getShapeGeoms(ShapeName1, "TORTERIOShpDiff_", False, False, CompareIDFields, CompareIDFieldArr IsNot Nothing, TypeOfArray, RasterExtents)
+                    Shp1Table = getShapeGeoms(ShapeName1, "TORTERIOShpDiff_", False, False, CompareIDFields, CompareIDFieldArr IsNot Nothing, AcPolyType, RasterExtents)
 
                     AcSendMessage(vbNewLine & "Einlesen der Shapeinformationen aus " & ShapeName2, True, False, True)
-                    Shp2Table = getShapeGeoms(ShapeName2, "TORTERIOShpDiff_", False, False, CompareIDFields, CompareIDFieldArr IsNot Nothing, TypeOfArray, RasterExtents)
+                    Shp2Table = getShapeGeoms(ShapeName2, "TORTERIOShpDiff_", False, False, CompareIDFields, CompareIDFieldArr IsNot Nothing, AcPolyType, RasterExtents)
 
                     ' Both shapes must deliver at least one row.
                     getShapeCompareDiff = (Not Shp1Table Is Nothing AndAlso Shp1Table.Rows.Count > 0 AndAlso Not Shp2Table Is Nothing AndAlso Shp2Table.Rows.Count > 0)
