@@ -390,12 +390,12 @@ Public Class TORTERIOFdoConn
             ' 0.
             For ziel_yi As Double = RasterExtents.MinPoint.Y To RasterExtents.MaxPoint.Y Step RasterDist.Y
                 For ziel_xi As Double = RasterExtents.MinPoint.X To RasterExtents.MaxPoint.X Step RasterDist.X
-                    Dim AcadEntStrtPnts As New Point3d(ziel_xi, ziel_yi, 0.0)
+                    Dim SearchPnt As New Point3d(ziel_xi, ziel_yi, 0.0)
 
                     ' Each sample is located independently in both tables with the fixed
                     ' pTolerance, not the user's tolerance.
-                    Dim row1 As DataRow = findPolyInTable(TrAct, AcadDoc.Database, ShpTable1, AcadEntStrtPnts, pTolerance)
-                    Dim row2 As DataRow = findPolyInTable(TrAct, AcadDoc.Database, ShpTable2, AcadEntStrtPnts, pTolerance)
+                    Dim row1 As DataRow = findPolyInTable(TrAct, AcadDoc.Database, ShpTable1, SearchPnt, pTolerance)
+                    Dim row2 As DataRow = findPolyInTable(TrAct, AcadDoc.Database, ShpTable2, SearchPnt, pTolerance)
                     ' A sample inside a polygon of both datasets is marked only when ID fields are
                     ' given and one of them differs. Values are compared as text, so 1 and "1"
                     ' count as equal, and blank field names are skipped.
@@ -413,7 +413,7 @@ Public Class TORTERIOFdoConn
                                 End If
                             Next
                             If CompRes = False Then
-                                drawErrMark(TrAct, ModSp, AcadEntStrtPnts, ShapeDiffDataID)
+                                drawErrMark(TrAct, ModSp, SearchPnt, ShapeDiffDataID)
                                 CompErrGeom += 1
                             End If
                         End If
@@ -421,11 +421,11 @@ Public Class TORTERIOFdoConn
                         ' Beide Shapes Außerhalb
                     ElseIf row1 Is Nothing Then
                         ' Keine Fläche aus Shape 1 am Rasterpunkt
-                        drawErrMark(TrAct, ModSp, AcadEntStrtPnts, ShapeNoGeomID1)
+                        drawErrMark(TrAct, ModSp, SearchPnt, ShapeNoGeomID1)
                         CompErrGeom += 1
                     ElseIf row2 Is Nothing Then
                         ' Keine Fläche aus Shape 2 am Rasterpunkt
-                        drawErrMark(TrAct, ModSp, AcadEntStrtPnts, ShapeNoGeomID2)
+                        drawErrMark(TrAct, ModSp, SearchPnt, ShapeNoGeomID2)
                         CompErrGeom += 1
                     End If
                     CompCount += 1
@@ -832,7 +832,7 @@ Public Class TORTERIOFdoConn
         ' analyse polygons and interiours
         Dim retVal As Boolean = True
         Try
-            Dim coordinateIterator As MgCoordinateIterator = DirectCast(DirectCast(Geom, MgPolygon).ExteriorRing, MgRing).Coordinates
+            Dim coordinateIterator As MgCoordinateIterator = DirectCast(Geom, MgPolygon).ExteriorRing.Coordinates
             Dim AcadPoly As Entity = Nothing
 
             ' The exterior ring is always drawn as a Polyline2d first. Its extents drive the
@@ -843,7 +843,7 @@ Public Class TORTERIOFdoConn
                 ' An ExtentsFilter equal to a freshly constructed Extents3d means no filtering.
                 If Not (ExtentsFilter.MinPoint = (New Extents3d).MinPoint AndAlso
                     ExtentsFilter.MaxPoint = (New Extents3d).MaxPoint) Then
-                    Dim AcadPoly2dExt As Extents3d = TORTERIOAcTools.getAcadOrigExtents3D(DirectCast(AcadPoly2d, Entity))
+                    Dim AcadPoly2dExt As Extents3d = TORTERIOAcTools.getAcadOrigExtents3D(AcadPoly2d)
                     ' Only polygons whose extents lie completely outside the filter are dropped;
                     ' touching or overlapping ones are kept.
                     If AcadPoly2dExt.MaxPoint.X < ExtentsFilter.MinPoint.X Then
@@ -870,7 +870,7 @@ Public Class TORTERIOFdoConn
                                     If Not LayerGeomIslandsID.IsValid Then
                                         LayerGeomIslandsID = TORTERIOAcTools.createLayer(TrAct, ModSp.Database, ShapeLayerPrefix & ShpName & "_Inseln", 7, -1, 0.0, "", True, True, 0)
                                     End If
-                                    coordinateIterator = (DirectCast(DirectCast(Geom, MgPolygon).GetInteriorRing(PolyInteriorRingCnt), MgRing)).Coordinates
+                                    coordinateIterator = DirectCast(Geom, MgPolygon).GetInteriorRing(PolyInteriorRingCnt).Coordinates
                                     AcadPoly = createPolyFromFdo(coordinateIterator, True, TrAct, ModSp, LayerGeomIslandsID)
                                     If Not AcadPoly Is Nothing Then
                                         createRowData(DestTable, FtrRdr, AcadPoly, ShpName, True)
@@ -892,7 +892,7 @@ Public Class TORTERIOFdoConn
                             AcadPoly2d.Erase()
                             AcadPoly2d.Dispose()
                             For PolyInteriorRingCnt As Integer = 0 To DirectCast(Geom, MgPolygon).InteriorRingCount - 1
-                                coordinateIterator = (DirectCast(DirectCast(Geom, MgPolygon).GetInteriorRing(PolyInteriorRingCnt), MgRing)).Coordinates
+                                coordinateIterator = DirectCast(Geom, MgPolygon).GetInteriorRing(PolyInteriorRingCnt).Coordinates
                                 Dim AcadPoly2d_Hole As Polyline2d = createPolyFromFdo(coordinateIterator, True, TrAct, ModSp, LayerGeomID)
                                 If Not AcadPoly2d_Hole Is Nothing Then
                                     AcadMPoly.AppendLoopFromBoundary(AcadPoly2d_Hole, False, pTolerance)
@@ -1507,13 +1507,11 @@ Public Class TORTERIOFdoConn
             Return Hex(LineColor)
         End Function
         Friend Function getLineType() As String
-            Dim retLineType As String = "Solid"
             ' Solid, Continuous and Ausgezogen in any casing map to Solid; any other name is
             ' passed through unchanged.
             If LineType.ToUpper = "SOLID" OrElse LineType.ToUpper = "CONTINUOUS" OrElse LineType.ToUpper = "AUSGEZOGEN" Then
                 Return "Solid"
             End If
-            retLineType = LineType
             Return LineType
         End Function
         Friend Function getLineWeight() As String
