@@ -1,4 +1,4 @@
-Public Class Job09ThematicsTests
+Public Class ThematicsTests
 
     Private Shared Function DispRep(filter As String, colour As Integer) As TORTERIOFdoConn.TORTERIOFdoDispRep
         Return New TORTERIOFdoConn.TORTERIOFdoDispRep With {.FilterStr = filter, .AreaForeGroundColor = colour, .LineColor = colour, .LineType = "Continuous", .LineWeight = 0.5}

@@ -1,6 +1,6 @@
 Imports Autodesk.AutoCAD.ApplicationServices
 
-Public Class Job01LoadTests
+Public Class LoadTests
 
     <Fact>
     Public Sub HostLoadsPlugin_SetsAppsPathThreeLevelsUp_AndAnnounces()

@@ -2,9 +2,9 @@ Imports System.Windows.Forms
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 
-''' <summary>Jobs 5 to 7: the compare options dialog, the vector and the raster comparison. The dialog is answered by
+''' <summary>The compare options dialog, the vector and the raster comparison. The dialog is answered by
 ''' a timer on the test's (the UI) thread that works the controls of the open form.</summary>
-Public Class Job05to07CompareTests
+Public Class CompareTests
 
     ''' <summary>Runs body with input on the console; each timer tick does the next step on the top open form (the
     ''' dialog, or a message box over it). Forms still open after the last step are closed.</summary>
@@ -73,7 +73,7 @@ Public Class Job05to07CompareTests
 
     Private Const Square As String = "POLYGON((0 0,10 0,10 10,0 10,0 0))"
 
-    ' ---- Job 5: getShapeCompareOptions ----
+    ' ---- getShapeCompareOptions ----
 
     <Fact>
     Public Sub Options_TwoShapesOK_ReturnsTypedAndPickedValues()
@@ -162,7 +162,7 @@ Public Class Job05to07CompareTests
         Assert.Equal("7," & vbBack, taken)
     End Sub
 
-    ' ---- Job 6: getShapeCompareDiff, vector ----
+    ' ---- getShapeCompareDiff, vector ----
 
     <Fact>
     Public Sub Vector_MarksUnmatchedOtherNameAndMovedVertex_NotEqualOnes()
@@ -209,7 +209,7 @@ Public Class Job05to07CompareTests
         Assert.DoesNotContain(Marks("FdoCompareErr_VertexErr_"), Function(l) l.Contains("(10.3,"))
     End Sub
 
-    ' ---- Job 7: getShapeCompareDiff, raster ----
+    ' ---- getShapeCompareDiff, raster ----
 
     <Fact>
     Public Sub Raster_MarksSamplesCoveredOnceOrWithOtherId_AndRemovesMPolygons()

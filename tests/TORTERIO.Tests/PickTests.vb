@@ -1,8 +1,8 @@
 Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 
-''' <summary>Jobs 10-12: the user picks feature entities of map layers by their handles.</summary>
-Public Class Job10to12PickTests
+''' <summary>The user picks feature entities of map layers by their handles.</summary>
+Public Class PickTests
 
     ''' <summary>Host with layers PTS (point), LIN (line), POL (polygon with a hole starting at 0,0; multipolygon).</summary>
     Private Shared Sub OpenMap()
@@ -31,7 +31,7 @@ Public Class Job10to12PickTests
     End Function
 
     <Fact>
-    Public Sub Job10_PickedFeature_ValuesComeBackByName()
+    Public Sub getFdoFeatureData_PickedFeature_ValuesComeBackByName()
         OpenMap()
         Dim data As Dictionary(Of String, Object) = Nothing
         Run(Picks("PTS")(1) & vbLf, Sub() data = TORTERIOFdoConn.getFdoFeatureData(Application.DocumentManager.MdiActiveDocument, "Pick a feature:"))
@@ -44,7 +44,7 @@ Public Class Job10to12PickTests
     <Theory>
     <InlineData(False)>
     <InlineData(True)>
-    Public Sub Job10_NothingPickedOrNoFeature_EmptyResult(pickOtherEntity As Boolean)
+    Public Sub getFdoFeatureData_NothingPickedOrNoFeature_EmptyResult(pickOtherEntity As Boolean)
         OpenMap()
         Dim answer As String = ""
         If pickOtherEntity Then
@@ -66,7 +66,7 @@ Public Class Job10to12PickTests
     <InlineData(1, "DBPoint")>
     <InlineData(2, "Curve0 Curve100 Curve4")>
     <InlineData(3, "MPolygon96")>
-    Public Sub Job11_PickedFeaturesBecomeEntities_ByGeomType(geomType As Integer, expected As String)
+    Public Sub convertFdoGeomToAcadGeom_PickedFeaturesBecomeEntities_ByGeomType(geomType As Integer, expected As String)
         OpenMap()
         Dim sel As Object = Pick(Picks("PTS")(0) & " " & Picks("LIN")(0) & " " & Picks("POL")(0), False)
         Assert.Equal(expected, Shapes(TORTERIOFdoConn.convertFdoGeomToAcadGeom(sel, geomType, 0.001)))
@@ -75,7 +75,7 @@ Public Class Job10to12PickTests
     <Theory>
     <InlineData(True, 1)>
     <InlineData(False, 2)>
-    Public Sub Job11_SingleEntOnly_TakesOnePick_ElseAll(singleEnt As Boolean, expected As Integer)
+    Public Sub getFdoSelection_SingleEntOnly_TakesOnePick_ElseAll(singleEnt As Boolean, expected As Integer)
         OpenMap()
         Dim sel As Object = Pick(String.Join(" ", Picks("PTS")), singleEnt)
         Assert.Equal(expected, TORTERIOFdoConn.convertFdoGeomToAcadGeom(sel, 1, 0.001).Count)
@@ -83,7 +83,7 @@ Public Class Job10to12PickTests
     End Sub
 
     <Fact>
-    Public Sub Job12_PolygonsBecomeOutlinesAndIslands_PartByPart()
+    Public Sub convertFdoPolygonToAcadPolylines_PolygonsBecomeOutlinesAndIslands_PartByPart()
         OpenMap()
         Dim sel As Object = Pick(Picks("PTS")(0) & " " & Picks("LIN")(0) & " " & String.Join(" ", Picks("POL")), False)
         Dim result As Collection = TORTERIOFdoConn.convertFdoPolygonToAcadPolylines(sel, 0.001)

@@ -2,8 +2,8 @@ Imports Autodesk.AutoCAD.ApplicationServices
 Imports Autodesk.AutoCAD.DatabaseServices
 Imports Autodesk.AutoCAD.Geometry
 
-''' <summary>Job 13: getFdoStructure + writeEntsToFDO write table rows as new features.</summary>
-Public Class Job13ExportTests
+''' <summary>getFdoStructure + writeEntsToFDO write table rows as new features.</summary>
+Public Class ExportTests
 
     ''' <summary>Writes a one-feature shapefile and attaches it as map layer EXPORT.</summary>
     Private Shared Function Attach(oldWkt As String) As String

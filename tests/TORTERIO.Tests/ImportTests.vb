@@ -4,8 +4,8 @@ Imports Autodesk.Gis.Map.Platform
 Imports NetTopologySuite.Features
 Imports TORTERIO.ObleTia.FdoLinkLoad
 
-''' <summary>Jobs 2, 3, 4 and 8: LoadShp, XXX_TestFdoLink_01, getLoadedShapes, getShapeGeoms.</summary>
-Public Class Job02to04And08ImportTests
+''' <summary>LoadShp, XXX_TestFdoLink_01, getLoadedShapes and getShapeGeoms.</summary>
+Public Class ImportTests
 
     Private Const HolePoly As String = "POLYGON ((0 0, 100 0, 100 100, 0 100, 0 0), (20 20, 20 40, 40 40, 40 20, 20 20))"
 
@@ -28,7 +28,7 @@ Public Class Job02to04And08ImportTests
     End Function
 
     <Fact>
-    Public Sub Job02_LoadShp_OpensFlwiAtItsFixedPathUnderDriveC_AsSolidAreaLayer()
+    Public Sub LoadShp_OpensFlwiAtItsFixedPathUnderDriveC_AsSolidAreaLayer()
         Dim c As String = NewFolder()
         Dim dir As String = c & "/data_user/Projects/A__Region/Client_00001/Raumplanung/200802/FwpNutzBRes/shpPlay"
         Directory.CreateDirectory(dir)
@@ -43,7 +43,7 @@ Public Class Job02to04And08ImportTests
     End Sub
 
     <Fact>
-    Public Sub Job03_XXX_TestFdoLink_01_DrawsPolygonsInsideWindow_HolesOnInseln()
+    Public Sub XXX_TestFdoLink_01_DrawsPolygonsInsideWindow_HolesOnInseln()
         Dim shp As String = WriteShp(Path.Combine(NewFolder(), "widmungen.shp"),
             New Object() {HolePoly, 1, "hole", 1.5},
             New Object() {"MULTIPOLYGON (((200 0, 300 0, 300 50, 200 50, 200 0)), ((400 0, 450 0, 450 50, 400 0)))", 2, "multi", 2.5},
@@ -59,7 +59,7 @@ Public Class Job02to04And08ImportTests
     End Sub
 
     <Fact>
-    Public Sub Job04_getLoadedShapes_ListsOnlyVisibleLayers()
+    Public Sub getLoadedShapes_ListsOnlyVisibleLayers()
         Dim dir As String = NewFolder()
         Host.Open({"--layer", "A=" & WriteShp(dir & "/a.shp", New Object() {"POINT (1 1)", 1, "a", 1.0}),
                    "--layer", "B=" & WriteShp(dir & "/b.shp", New Object() {"POINT (2 2)", 2, "b", 2.0}),
@@ -71,7 +71,7 @@ Public Class Job02to04And08ImportTests
     <Theory>
     <InlineData(True)>
     <InlineData(False)>
-    Public Sub Job08_getShapeGeoms_Polyline2d_RowPerOutline_AndIslandRowsWhenAsked(islands As Boolean)
+    Public Sub getShapeGeoms_Polyline2d_RowPerOutline_AndIslandRowsWhenAsked(islands As Boolean)
         Host.Open({"--layer", "POLY=" & WriteShp(Path.Combine(NewFolder(), "poly.shp"), New Object() {HolePoly, 1, "hole", 1.5})})
         Dim t As DataTable = Geoms("poly", "P_", False, islands, "", True, GetType(Polyline2d))
         Assert.Equal("EntHandle EntIsIsland EntLen EntArea EntExtMinX EntExtMinY EntExtMaxX EntExtMaxY ShapeName FeatId ID NAME VALUE",
